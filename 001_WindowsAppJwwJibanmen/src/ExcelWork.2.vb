@@ -18,7 +18,6 @@ Partial Public Class ExcelWork
         Dim xlSheet As Excel.Worksheet
         Dim xlRange As Excel.Range = Nothing
         Dim i As Integer = 0
-        Dim j As Integer
         ' Column offset added to every column index. It never changes in this method, so every
         ' table starts in column A. i is the row offset of the table being written.
         Dim nHgt As Integer = 0
@@ -46,6 +45,96 @@ Partial Public Class ExcelWork
         'Worksheetオブジェクト取得
         xlRange = xlSheet.Cells
 
+        WriteTables(xlSheet, i, nHgt)
+
+        ' These wrappers are released before saving. xlBook and xlBooks are kept because SaveAs
+        ' and Close still need them.
+        Marshal.ReleaseComObject(xlRange)
+        Marshal.ReleaseComObject(xlSheet)
+        Marshal.ReleaseComObject(xlSheets)
+
+        '保存確認
+        On Error GoTo err_exit
+        '名前を付けて保存
+        If Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+            ' Saving happens only when the user confirms the dialog. Because of the On Error line
+            ' above, any failure in the dialogs or in SaveAs jumps to err_exit, so the workbook is
+            ' still closed and Excel still quit.
+            xlBook.SaveAs(Form1.SaveFileDialog1.FileName)
+        ElseIf Form1.SaveFileDialog1.ShowDialog() = DialogResult.No Then
+            If Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
+                xlBook.SaveAs(Form1.SaveFileDialog1.FileName)
+            End If
+        Else
+            ' Nothing is written to disk in this case, and Close(False) below drops the workbook.
+            MessageBox.Show("データは保存されませんでした。", "注意")
+
+        End If
+' This label is reached both by falling through normally and through On Error. The cleanup below
+' must run on both paths.
+err_exit:
+
+        ' False closes without saving and without prompting, whether or not SaveAs ran. Anything
+        ' not saved by then is discarded.
+        xlBook.Close(False)
+        ' The book is released before its Workbooks collection, child before parent.
+        Marshal.ReleaseComObject(xlBook)
+        Marshal.ReleaseComObject(xlBooks)
+
+        ' Quit must come before ReleaseComObject on xlApp, because the wrapper cannot be used once
+        ' it is released.
+        xlApp.Quit()
+
+        Marshal.ReleaseComObject(xlApp)
+
+    End Sub
+
+    ''' <summary>
+    ''' Opens the workbook at sPath and writes the same table or tables on the sheet SheetName, with
+    ''' their top-left cell at TopCellName; the book's other content stays. It then saves and closes
+    ''' the workbook and quits Excel.
+    ''' </summary>
+    Public Sub ExcelOpen()
+
+        Dim xlApp As Excel.Application = Nothing
+        Dim xlBooks As Excel.Workbooks = Nothing
+        Dim xlBook As Excel.Workbook
+        Dim xlSheet As Excel.Worksheet
+        Dim xlRange As Excel.Range = Nothing
+
+        'Excel起動
+        xlApp = New Excel.Application
+        xlApp.DisplayAlerts = True
+
+        xlBooks = xlApp.Workbooks
+        'Workbookを開く
+        xlBook = xlBooks.Open(sPath)
+        xlSheet = xlBook.Sheets(SheetName)
+        '表の左上のセル
+        xlRange = xlSheet.Range(TopCellName)
+
+        WriteTables(xlSheet, xlRange.Row - 1, xlRange.Column - 1)
+
+        Marshal.ReleaseComObject(xlRange)
+        Marshal.ReleaseComObject(xlSheet)
+
+        xlBook.Save()
+        xlBook.Close(False)
+        Marshal.ReleaseComObject(xlBook)
+        Marshal.ReleaseComObject(xlBooks)
+
+        xlApp.Quit()
+
+        Marshal.ReleaseComObject(xlApp)
+
+    End Sub
+
+    ''' <summary>
+    ''' Writes the ground-level table or tables on xlSheet, their top-left cell i rows below and
+    ''' nHgt columns right of A1.
+    ''' </summary>
+    Private Sub WriteTables(xlSheet As Excel.Worksheet, i As Integer, nHgt As Integer)
+        Dim j As Integer
         ' False writes one table from stTable, sEachRng, stTrape and the unnumbered totals. True
         ' writes up to three tables, stacked downward, from the 1, 2 and 3 variants.
         If bJbnMode = False Then
@@ -507,46 +596,6 @@ Partial Public Class ExcelWork
             MessageBox.Show("書き出しが完了しました。", "確認")
 
         End If
-
-        ' These wrappers are released before saving. xlBook and xlBooks are kept because SaveAs
-        ' and Close still need them.
-        Marshal.ReleaseComObject(xlRange)
-        Marshal.ReleaseComObject(xlSheet)
-        Marshal.ReleaseComObject(xlSheets)
-
-        '保存確認
-        On Error GoTo err_exit
-        '名前を付けて保存
-        If Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-            ' Saving happens only when the user confirms the dialog. Because of the On Error line
-            ' above, any failure in the dialogs or in SaveAs jumps to err_exit, so the workbook is
-            ' still closed and Excel still quit.
-            xlBook.SaveAs(Form1.SaveFileDialog1.FileName)
-        ElseIf Form1.SaveFileDialog1.ShowDialog() = DialogResult.No Then
-            If Form1.SaveFileDialog1.ShowDialog() = DialogResult.OK Then
-                xlBook.SaveAs(Form1.SaveFileDialog1.FileName)
-            End If
-        Else
-            ' Nothing is written to disk in this case, and Close(False) below drops the workbook.
-            MessageBox.Show("データは保存されませんでした。", "注意")
-
-        End If
-' This label is reached both by falling through normally and through On Error. The cleanup below
-' must run on both paths.
-err_exit:
-
-        ' False closes without saving and without prompting, whether or not SaveAs ran. Anything
-        ' not saved by then is discarded.
-        xlBook.Close(False)
-        ' The book is released before its Workbooks collection, child before parent.
-        Marshal.ReleaseComObject(xlBook)
-        Marshal.ReleaseComObject(xlBooks)
-
-        ' Quit must come before ReleaseComObject on xlApp, because the wrapper cannot be used once
-        ' it is released.
-        xlApp.Quit()
-
-        Marshal.ReleaseComObject(xlApp)
 
     End Sub
 

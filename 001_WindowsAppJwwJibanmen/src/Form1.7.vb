@@ -109,7 +109,7 @@ Partial Public Class Form1
 
                 ' This runs after the text type is settled. This branch does not assign siTxtTypeH
                 ' itself before it is read for TextHeight below.
-                Call TextOprtn()
+                Call MyTextWork.TextOprtn()
 
                 ' The settings file has eight lines: group, layer, line number, text type, export
                 ' flag, height scale, colour, and a final False. The other branch writes a
@@ -411,9 +411,9 @@ Partial Public Class Form1
                 Call TableMake2(dDmmyRst)
                 If Tm = 3 Then Call TableMake3(dRestRng)
 
-                Call TextOut1()
-                Call TextOut2()
-                If Tm = 3 Then Call TextOut3()
+                Call MyTextWork.TextOut1()
+                Call MyTextWork.TextOut2()
+                If Tm = 3 Then Call MyTextWork.TextOut3()
 
                 ' iFlag 1 exports to a new workbook. iFlag 2 exports to an existing file, using a
                 ' sheet name and top cell from frmDialog5. iFlag 3 closes with a notice. Any other

@@ -107,6 +107,10 @@ Public Class Form1
 
         ' False (0) means file mode.
         If ACADflg = 0 Then
+            ' The table goes to the group, layer and line colour that the file gives.
+            sCngLayerG = sLayerG
+            sCngLayerY = sLayerY
+            iCngLnType = iLnType
             Call TableMake(0)
             Call TextOut()
         Else

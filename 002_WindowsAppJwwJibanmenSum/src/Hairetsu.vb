@@ -120,6 +120,10 @@ Public Module Hairetsu
         Dim ptX As Double
         Dim ptY As Double
     End Structure
+    Public Structure Point_type
+        Dim ptX As Double
+        Dim ptY As Double
+    End Structure
     ''' <summary>
     ''' Sized and filled by TableMake; every position is relative to the table's top-left corner
     ''' at (0,0).

@@ -1,0 +1,19 @@
+''' <summary>
+''' Where to cut: from the lowest point, from the highest, or at the level in TextBox1. Cancelflg is 0 when
+''' confirmed and 1 when cancelled.
+''' </summary>
+Public Class Form11
+
+    Public Cancelflg As Integer
+
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
+        Cancelflg = 0
+        Me.Close()
+    End Sub
+
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
+        Cancelflg = 1
+        Me.Close()
+    End Sub
+
+End Class

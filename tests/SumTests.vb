@@ -1,0 +1,33 @@
+Imports WindowsAppJwwJibanmenSum
+
+''' <summary>
+''' 002: the summary table over several buildings' results.
+''' </summary>
+Public Class SumTests
+
+    Private Shared Sub RunSum(form As Form1)
+        Using d As New DialogDriver
+            form.Show()
+            Assert.Empty(d.Unexpected)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub JwcadModeWritesSummaryTableUnderTheFilesLayer()
+        FreshModule(GetType(Hairetsu))
+        LayJwcTemp(SampleLines("jwc_temp_002.txt").Select(Function(l) If(l = "lg0", "lg3", If(l = "ly0", "ly5", If(l = "lc1", "lc2", l)))).ToArray())
+        Dim form As New Form1
+        RunSum(form)
+
+        Dim out As String() = JwcTemp()
+        Assert.True(form.IsDisposed)
+        Assert.Equal(New String() {"lg3", "ly5", "lc2", "lt1"}, out.SkipWhile(Function(l) Not l.StartsWith("hcd")).Skip(1).Take(4).ToArray())
+        Assert.Contains("ch 600 -760 1 0 ""1", out)
+        Assert.Contains("ch 2150 -1560 1 0 ""100", out)
+        Assert.Contains("ch 5000 -1560 1 0 ""130", out)
+        Assert.Contains(out, Function(l) l.EndsWith("""1.300000"))
+        Assert.Contains(out, Function(l) l.EndsWith("""設計GL + 1.300 m"))
+        Assert.Equal("#", out.Last())
+    End Sub
+
+End Class
