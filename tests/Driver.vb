@@ -37,10 +37,10 @@ Public Class DialogDriver
     End Sub
 
     Private Sub Scan(sender As Object, e As EventArgs)
-        For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If Not f.Visible Then
-                Handled.Remove(f)
-            ElseIf f.Modal AndAlso Handled.Add(f) Then
+        Dim shown As List(Of Form) = Application.OpenForms.Cast(Of Form).Where(Function(f) f.Visible).ToList()
+        Handled.IntersectWith(shown)
+        For Each f As Form In shown
+            If f.Modal AndAlso Handled.Add(f) Then
                 Dim key As String = If(f.GetType().Name = "DialogForm", "DialogForm", f.Name)
                 If f.GetType().Name = "MessageBoxForm" Then
                     Messages.Add(Field(Of String)(f, "msgbox_text"))
@@ -51,6 +51,8 @@ Public Class DialogDriver
                     Unexpected.Add(key)
                     f.Close()
                 End If
+                ' An answered form is closed by now; the same form may be shown again.
+                If Not f.Visible Then Handled.Remove(f)
             End If
         Next
     End Sub

@@ -1,0 +1,197 @@
+Imports System.Reflection
+Imports WindowsAppJwwJibanmen
+
+''' <summary>
+''' 001: the ground level of a lot, each job through Form1 as the program starts it.
+''' </summary>
+Public Class JibanmenTests
+
+    ''' <summary>
+    ''' The program's main form, its default instance.
+    ''' </summary>
+    Private Shared Function MainForm() As Form1
+        Dim myProject As Type = GetType(Form1).Assembly.GetType("WindowsAppJwwJibanmen.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        Return forms.GetType().GetProperty("Form1").GetValue(forms)
+    End Function
+
+    ''' <summary>
+    ''' A new start in the working folder: the sample outline (or the given lines), the shipped
+    ''' empty data files, and the module as a new process has it.
+    ''' </summary>
+    Private Shared Sub NewStart(Optional jwc As String() = Nothing)
+        FreshModule(GetType(Hairetsu))
+        LayJwcTemp(If(jwc, SampleLines("jwc_temp_001.txt")))
+        For Each name In {"LicenseKey.ini", "Frequency.ini", "Initialize.ini", "DATA2.ini"}
+            File.WriteAllText(Path.Combine(Folder, name), "")
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Starts behind the licence gate: the outline is read as Form1_Load reads it once the
+    ''' licence passes, and the form is shown.
+    ''' </summary>
+    Private Shared Function StartBehindGate(Optional jwc As String() = Nothing) As Form1
+        NewStart(jwc)
+        Dim form As Form1 = MainForm()
+        form.MyTextWork.TextIn()
+        form.ACADflg = True
+        form.Show()
+        form.ACADflg = False
+        Return form
+    End Function
+
+    Private Shared Function List(form As Form1) As ListBox
+        Return form.Controls.Find("ListBox1", True)(0)
+    End Function
+
+    ''' <summary>
+    ''' Enters heights point by point as a user would: select, type, 入力.
+    ''' </summary>
+    Private Shared Sub EnterHeights(form As Form1, ParamArray heights() As String)
+        For i = 0 To heights.Length - 1
+            List(form).SelectedIndex = i
+            Dim h() As String = heights(i).Split("/"c)
+            DialogDriver.SetText(form, "TextBox1", h(0))
+            DialogDriver.SetText(form, "TextBox2", If(h.Length > 1, h(1), ""))
+            DialogDriver.Click(form, "Button1")
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub StartWithNoLicenceShowsTrialOverAndRefusesAWrongKey()
+        NewStart()
+        Dim shownAgain As String = Nothing
+        Using d As New DialogDriver
+            d.Answer("Form6", Sub(f) DialogDriver.Click(f, "Button2"))
+            d.Answer("Form7", Sub(f)
+                                  DialogDriver.SetText(f, "TextBox1", "not the key")
+                                  DialogDriver.Click(f, "Button1")
+                              End Sub)
+            d.Answer("Form7", Sub(f)
+                                  shownAgain = f.Controls.Find("Label4", True)(0).Text
+                                  DialogDriver.Click(f, "Button2")
+                              End Sub)
+            Dim form As Form1 = MainForm()
+            form.Show()
+            Assert.Empty(d.Unexpected)
+            Assert.True(form.IsDisposed)
+        End Using
+        Assert.Equal("ライセンスキーが異なります。", shownAgain)
+    End Sub
+
+    <Fact>
+    Public Sub LoadListsThePointsAndDrawsTheOutline()
+        Dim form As Form1 = StartBehindGate()
+        Assert.Equal({" No.01", " No.02", " No.03", " No.04"}, List(form).Items.Cast(Of String).ToArray())
+        Assert.NotNull(CType(form.Controls.Find("PictureBox1", True)(0), PictureBox).Image)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub HeightsAreEnteredWithTheCodesOwnMessages()
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            EnterHeights(form, "")
+            EnterHeights(form, "1000")
+            EnterHeights(form, "1.5/2")
+            Assert.Equal({"高さ①を入力して下さい。", "1000以上は入力できません。" & vbCrLf & "（ｍ単位で入力して下さい。）"}, d.Messages)
+        End Using
+        Assert.Equal("01 : ① 1.500  ② 2.000", List(form).Items(0))
+        Assert.Equal(1, List(form).SelectedIndex)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub CompleteOneRegionWritesTheDrawingIntoJwcTemp()
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            EnterHeights(form, "1")
+            DialogDriver.Click(form, "Button2")
+            Assert.Equal({"No.02,03,04が未入力です。"}, d.Messages)
+            EnterHeights(form, "1", "2", "2", "1")
+            d.Answer("Form3", Sub(f) DialogDriver.Click(f, "Button1"))
+            DialogDriver.Click(form, "Button2")
+            Assert.Empty(d.Unexpected)
+        End Using
+        Assert.True(form.IsDisposed)
+        Dim out As String() = JwcTemp()
+        Assert.Contains("ch 23450 -760 1 0 ""01-02", out)
+        Assert.Contains(out, Function(l) l.EndsWith(""" ( 1.000 + 2.000 ）× 20.000"))
+        Assert.Contains(out, Function(l) l.EndsWith("""70.000"))
+        Assert.Contains(out, Function(l) l.EndsWith("""105.000000"))
+        Assert.Contains(out, Function(l) l.EndsWith("""設計GL + 1.500 m"))
+        Assert.Equal({"1", "1", "2", "2", "2", "2", "1", "1"}, File.ReadAllLines(Path.Combine(Folder, "DATA2.ini")))
+    End Sub
+
+    ''' <summary>
+    ''' Heights more than 3 m apart, split where Form11 says: from the lowest point, from the
+    ''' highest, or at a typed level.
+    ''' </summary>
+    <Theory>
+    <InlineData("RadioButton1", "0", "5", "5", "0", 2)>
+    <InlineData("RadioButton2", "0", "5", "5", "0", 2)>
+    <InlineData("RadioButton3", "0", "5", "5", "0", 2)>
+    <InlineData("RadioButton1", "0", "7", "7", "0", 3)>
+    Public Sub CompleteSplitWritesEachBand(choice As String, h1 As String, h2 As String, h3 As String, h4 As String, bands As Integer)
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            EnterHeights(form, h1, h2, h3, h4)
+            d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
+            d.Answer("Form11", Sub(f)
+                                   DialogDriver.Check(f, choice)
+                                   DialogDriver.SetText(f, "TextBox1", "2")
+                                   DialogDriver.Click(f, "Button1")
+                               End Sub)
+            d.Answer("Form3", Sub(f) DialogDriver.Click(f, "Button1"))
+            DialogDriver.Click(form, "Button2")
+            Assert.Empty(d.Unexpected)
+        End Using
+        Dim out As String() = JwcTemp()
+        Assert.Equal(bands, {"地盤面①", "地盤面②", "地盤面③"}.Count(Function(b) out.Any(Function(l) l.EndsWith(""""c & b))))
+    End Sub
+
+    <Fact>
+    Public Sub CompleteOverNineMetresOnlySaysSo()
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            EnterHeights(form, "0", "10", "10", "0")
+            d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
+            d.Answer("Form11", Sub(f) DialogDriver.Click(f, "Button1"))
+            DialogDriver.Click(form, "Button2")
+            Assert.Equal({"高低差が９ｍを超えるため本ソフトでは算出できません。"}, d.Messages)
+        End Using
+        Assert.False(form.IsDisposed)
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub ReloadTakesTheLastHeightsFromData2()
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            DialogDriver.Click(form, "Button5")
+            Assert.Equal({"有効なデータはありません。"}, d.Messages)
+        End Using
+        File.WriteAllLines(Path.Combine(Folder, "DATA2.ini"), {"1", "1", "2", "2.5", "2", "2", "1", "1"})
+        DialogDriver.Click(form, "Button5")
+        Assert.Equal({"01 : ① 1.000", "02 : ① 2.000  ② 2.500", "03 : ① 2.000", "04 : ① 1.000"}, List(form).Items.Cast(Of String).ToArray())
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub HelpOpensForm2AndCancelCloses()
+        Dim form As Form1 = StartBehindGate()
+        Dim shown As String = Nothing
+        Using d As New DialogDriver
+            d.Answer("Form2", Sub(f)
+                                  shown = f.Text
+                                  DialogDriver.Click(f, "Button1")
+                              End Sub)
+            DialogDriver.Click(form, "Button3")
+        End Using
+        Assert.Equal("入力方法", shown)
+        DialogDriver.Click(form, "Button4")
+        Assert.True(form.IsDisposed)
+    End Sub
+
+End Class
