@@ -62,7 +62,11 @@ Public Class DialogDriver
     End Sub
 
     Public Shared Function Field(Of T)(o As Object, name As String) As T
-        Return o.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
+        Dim owner As Type = o.GetType()
+        While owner.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public) Is Nothing
+            owner = owner.BaseType
+        End While
+        Return owner.GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).GetValue(o)
     End Function
 
     Public Shared Sub Click(f As Control, name As String)

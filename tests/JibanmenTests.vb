@@ -41,6 +41,32 @@ Public Class JibanmenTests
         Return form
     End Function
 
+    Private Shared Function DefaultForm4OpenFileDialog() As OpenFileDialog
+        Dim myProject As Type = GetType(Form1).Assembly.GetType("WindowsAppJwwJibanmen.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        Dim form4 As Object = forms.GetType().GetProperty("Form4").GetValue(forms)
+        Return form4.GetType().GetProperty("OpenFileDialog1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form4)
+    End Function
+
+    ''' <summary>
+    ''' Heights entered and 完了 answered with the Excel box ticked and the given Form4 choice.
+    ''' </summary>
+    Private Shared Sub CompleteWithExport(d As DialogDriver, form As Form1, exportChoice As String, ParamArray heights() As String)
+        EnterHeights(form, heights)
+        d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
+        d.Answer("Form11", Sub(f) DialogDriver.Click(f, "Button1"))
+        d.Answer("Form3", Sub(f)
+                              DialogDriver.Check(f, "CheckBox1")
+                              DialogDriver.Click(f, "Button1")
+                          End Sub)
+        d.Answer("Form4", Sub(f)
+                              DialogDriver.Check(f, exportChoice)
+                              DialogDriver.Click(f, "Button1")
+                          End Sub)
+        DialogDriver.Click(form, "Button2")
+        Assert.Empty(d.Unexpected)
+    End Sub
+
     Private Shared Function List(form As Form1) As ListBox
         Return form.Controls.Find("ListBox1", True)(0)
     End Function
@@ -192,6 +218,57 @@ Public Class JibanmenTests
         Assert.Equal("入力方法", shown)
         DialogDriver.Click(form, "Button4")
         Assert.True(form.IsDisposed)
+    End Sub
+
+    <Theory>
+    <InlineData("1", "2", "2", "1", "平均地盤面", "設計GL + 1.500 m", 8)>
+    <InlineData("0", "5", "5", "0", "地盤面②", "設計GL + 4.000 m", 17)>
+    Public Sub ExportToANewWorkbookSavesTheTable(h1 As String, h2 As String, h3 As String, h4 As String, lastLabel As String, lastGL As String, lastRow As Integer)
+        Dim book As String = Path.Combine(Folder, "new" & lastRow & ".xlsx")
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            d.AnswerFile(form.SaveFileDialog1, book)
+            CompleteWithExport(d, form, "RadioButton1", h1, h2, h3, h4)
+            Assert.Contains("書き出しが完了しました。", d.Messages)
+        End Using
+        Using wb As New ClosedXML.Excel.XLWorkbook(book)
+            Dim ws = wb.Worksheet(1)
+            Assert.Equal("地盤面算定表", ws.Name)
+            Assert.Equal("範囲", ws.Cell(1, 1).GetString())
+            Assert.Equal("01-02", ws.Cell(2, 1).GetString())
+            Assert.Equal("合計", ws.Cell(6, 1).GetString())
+            Assert.Equal("面積／周長", ws.Cell(7, 1).GetString())
+            Assert.Equal(lastLabel, ws.Cell(lastRow, 1).GetString())
+            Assert.Equal(lastGL, ws.Cell(lastRow, 3).GetString())
+            Assert.True(ws.Cell(lastRow, 3).IsMerged())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub ExportToAnExistingWorkbookWritesAtTheGivenCellAndKeepsTheRest()
+        Dim book As String = Path.Combine(Folder, "existing.xlsx")
+        Using wb As New ClosedXML.Excel.XLWorkbook
+            wb.AddWorksheet("表紙").Cell(1, 1).SetValue("keep")
+            wb.AddWorksheet("算定")
+            wb.SaveAs(book)
+        End Using
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            d.AnswerFile(DefaultForm4OpenFileDialog(), book)
+            d.Answer("Form5", Sub(f)
+                                  DialogDriver.SetText(f, "TextBox1", "算定")
+                                  DialogDriver.SetText(f, "TextBox2", "C5")
+                                  DialogDriver.Click(f, "Button1")
+                              End Sub)
+            CompleteWithExport(d, form, "RadioButton2", "1", "2", "2", "1")
+        End Using
+        Using wb As New ClosedXML.Excel.XLWorkbook(book)
+            Assert.Equal("keep", wb.Worksheet("表紙").Cell(1, 1).GetString())
+            Dim ws = wb.Worksheet("算定")
+            Assert.Equal("範囲", ws.Cell(5, 3).GetString())
+            Assert.Equal(20.0, ws.Cell(6, 4).GetDouble())
+            Assert.Equal("設計GL + 1.500 m", ws.Cell(12, 5).GetString())
+        End Using
     End Sub
 
 End Class
