@@ -115,6 +115,16 @@ Public Class JibanmenTests
     End Sub
 
     <Fact>
+    Public Sub AnOutlineOfFewerThanThreePointsEndsTheProgram()
+        NewStart(SampleLines("jwc_temp_001.txt").Where(Function(l) Not l.StartsWith("hp3") AndAlso Not l.StartsWith("hp4")).ToArray())
+        Using d As New DialogDriver
+            MainForm().MyTextWork.TextIn()
+            Assert.Equal({"ポイントは３点以上入力して下さい。" & vbCrLf & "作業を終了します。"}, d.Messages)
+        End Using
+        Application.DoEvents()
+    End Sub
+
+    <Fact>
     Public Sub HeightsAreEnteredWithTheCodesOwnMessages()
         Dim form As Form1 = StartBehindGate()
         Using d As New DialogDriver
@@ -269,6 +279,37 @@ Public Class JibanmenTests
             Assert.Equal(20.0, ws.Cell(6, 4).GetDouble())
             Assert.Equal("設計GL + 1.500 m", ws.Cell(12, 5).GetString())
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutocadModeDrawsIntoAutocad()
+        NewStart()
+        Dim keisoku As String = Path.Combine(Folder, "Things", "Keisoku")
+        Directory.CreateDirectory(keisoku)
+        File.WriteAllText(Path.Combine(keisoku, "DATA8.ini"), "")
+        Dim form As New Form1 With {.ACADflg = True, .ACAD_DataPath = Folder, .LineNum = 3}
+        form.DnACADPath()
+        form.LineBoundary()
+        form.DnLine(0, 0, 20000, 0, 0)
+        form.DnLine(20000, 0, 20000, 15000, 1)
+        form.DnLine(20000, 15000, 0, 15000, 2)
+        form.DnLine(0, 15000, 0, 0, 3)
+        Dim drawn As String = Captured(Sub()
+                                           Using d As New DialogDriver
+                                               form.Show()
+                                               EnterHeights(form, "1", "2", "2", "1")
+                                               d.Answer("Form8", Sub(f) DialogDriver.Click(f, "Button1"))
+                                               DialogDriver.Click(form, "Button2")
+                                               Assert.Empty(d.Unexpected)
+                                           End Using
+                                       End Sub)
+        Assert.True(form.IsDisposed)
+        Dim lines As String() = drawn.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 500 01"))
+        Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 500 20,000"))
+        Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 500 設計GL + 1.500 m"))
+        Assert.True(lines.Count(Function(l) l.StartsWith("LINE")) > 20)
+        Assert.Equal({"500", "False", "1", "False"}, File.ReadAllLines(Path.Combine(keisoku, "DATA7.ini")))
     End Sub
 
 End Class

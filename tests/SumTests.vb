@@ -30,4 +30,34 @@ Public Class SumTests
         Assert.Equal("#", out.Last())
     End Sub
 
+    <Fact>
+    Public Sub JwcadModeWithNoTextSaysSo()
+        FreshModule(GetType(Hairetsu))
+        LayJwcTemp(SampleLines("jwc_temp_002.txt").Where(Function(l) Not l.StartsWith("ch")).ToArray())
+        Using d As New DialogDriver
+            Dim form As New Form1
+            form.Show()
+            Assert.Equal("有効な文字データがありません。", d.Messages.First())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub AutocadModeDrawsTheTableAtThePickedPoint()
+        FreshModule(GetType(Hairetsu))
+        Dim texts As String() = SampleLines("jwc_temp_002.txt").Where(Function(l) l.StartsWith("ch")).ToArray()
+        Dim form As New Form1 With {.ACADflg = True, .TextNum = texts.Length - 1}
+        form.DnTxtH(250)
+        form.TextBoundary()
+        For i = 0 To texts.Length - 1
+            form.DnText(texts(i), i)
+        Next
+        Dim drawn As String = Captured(Sub() RunSum(form))
+        Dim lines As String() = drawn.Split({vbLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 250 平均地盤面"))
+        Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 250 130 / 100 ＝ "))
+        Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 250 設計GL + 1.300 m"))
+        Assert.Equal(2, lines.Count(Function(l) l.StartsWith("CIRCLE")))
+        Assert.Equal(15, lines.Count(Function(l) l.StartsWith("LINE")))
+    End Sub
+
 End Class
