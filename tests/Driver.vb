@@ -114,12 +114,18 @@ Public Module WorkFolder
         Return File.ReadAllLines(Path.Combine(Folder, "jwc_temp.txt"))
     End Function
 
+    Private ReadOnly FirstPaths As New Dictionary(Of FieldInfo, Object)
+
     ''' <summary>
-    ''' Puts a program's module back as a new process has it, its file paths aside.
+    ''' Puts a program's module back as a new process has it: its file paths as they were first
+    ''' set, everything else empty.
     ''' </summary>
     Public Sub FreshModule(hairetsu As Type)
         For Each f In hairetsu.GetFields(BindingFlags.Public Or BindingFlags.Static)
-            If Not f.Name.StartsWith("sFilePath") AndAlso f.Name <> "MyCal" AndAlso Not f.IsInitOnly Then
+            If f.Name.StartsWith("sFilePath") Then
+                If Not FirstPaths.ContainsKey(f) Then FirstPaths(f) = f.GetValue(Nothing)
+                f.SetValue(Nothing, FirstPaths(f))
+            ElseIf f.Name <> "MyCal" Then
                 f.SetValue(Nothing, If(f.FieldType.IsValueType, Activator.CreateInstance(f.FieldType), Nothing))
             End If
         Next

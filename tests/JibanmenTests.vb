@@ -281,8 +281,10 @@ Public Class JibanmenTests
         End Using
     End Sub
 
-    <Fact>
-    Public Sub AutocadModeDrawsIntoAutocad()
+    ''' <summary>
+    ''' Form1 as the AutoCAD add-in hands it the sample outline, with the add-in's data folder.
+    ''' </summary>
+    Private Shared Function AcadForm() As Form1
         NewStart()
         Dim keisoku As String = Path.Combine(Folder, "Things", "Keisoku")
         Directory.CreateDirectory(keisoku)
@@ -294,6 +296,12 @@ Public Class JibanmenTests
         form.DnLine(20000, 0, 20000, 15000, 1)
         form.DnLine(20000, 15000, 0, 15000, 2)
         form.DnLine(0, 15000, 0, 0, 3)
+        Return form
+    End Function
+
+    <Fact>
+    Public Sub AutocadModeDrawsIntoAutocad()
+        Dim form As Form1 = AcadForm()
         Dim drawn As String = Captured(Sub()
                                            Using d As New DialogDriver
                                                form.Show()
@@ -309,7 +317,35 @@ Public Class JibanmenTests
         Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 500 20,000"))
         Assert.Contains(lines, Function(l) l.StartsWith("TEXT") AndAlso l.EndsWith(" 500 設計GL + 1.500 m"))
         Assert.True(lines.Count(Function(l) l.StartsWith("LINE")) > 20)
-        Assert.Equal({"500", "False", "1", "False"}, File.ReadAllLines(Path.Combine(keisoku, "DATA7.ini")))
+        Assert.Equal({"500", "False", "1", "False"}, File.ReadAllLines(Path.Combine(Folder, "Things", "Keisoku", "DATA7.ini")))
+    End Sub
+
+    <Fact>
+    Public Sub AutocadModeSplitBuildsTheBandsAndExportsThemOnly()
+        Dim book As String = Path.Combine(Folder, "acad.xlsx")
+        Dim form As Form1 = AcadForm()
+        Dim drawn As String = Captured(Sub()
+                                           Using d As New DialogDriver
+                                               form.Show()
+                                               EnterHeights(form, "0", "5", "5", "0")
+                                               d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
+                                               d.Answer("Form11", Sub(f) DialogDriver.Click(f, "Button1"))
+                                               d.Answer("Form8", Sub(f)
+                                                                     DialogDriver.Check(f, "CheckBox1")
+                                                                     DialogDriver.Click(f, "Button1")
+                                                                 End Sub)
+                                               d.Answer("Form4", Sub(f) DialogDriver.Click(f, "Button1"))
+                                               d.AnswerFile(MainForm().SaveFileDialog1, book)
+                                               DialogDriver.Click(form, "Button2")
+                                               Assert.Empty(d.Unexpected)
+                                           End Using
+                                       End Sub)
+        Assert.True(form.IsDisposed)
+        Assert.DoesNotContain("TEXT", drawn)
+        Using wb As New ClosedXML.Excel.XLWorkbook(book)
+            Assert.Equal("地盤面①", wb.Worksheet(1).Cell(8, 1).GetString())
+            Assert.Equal("地盤面②", wb.Worksheet(1).Cell(17, 1).GetString())
+        End Using
     End Sub
 
 End Class

@@ -557,6 +557,9 @@ Partial Public Class Form1
 
                 TextHeight = 20 * siTxtTypeH / 3
 
+                ReDim stMidashi1(VertCnt1)
+                ReDim TblFlag1(VertCnt1)
+
                 For i = 0 To VertCnt1
 
                     DirectionRad = MyCal.VecDirection(datTextStart.ptX, datTextStart.ptY, stPolyline1(i).ptX, stPolyline1(i).ptY)
@@ -581,6 +584,9 @@ Partial Public Class Form1
                 datTextStart.ptY = FocusPntMake(stPolyline2).ptY
 
                 TextHeight = 20 * siTxtTypeH / 3
+
+                ReDim stMidashi2(VertCnt2)
+                ReDim TblFlag2(VertCnt2)
 
                 For i = 0 To VertCnt2
 
@@ -608,6 +614,9 @@ Partial Public Class Form1
                     datTextStart.ptY = FocusPntMake(stPolyline3).ptY
 
                     TextHeight = 20 * siTxtTypeH / 3
+
+                    ReDim stMidashi3(VertCnt3)
+                    ReDim TblFlag3(VertCnt3)
 
                     For i = 0 To VertCnt3
 

@@ -73,7 +73,7 @@ Public Class AcadModelSpace
     End Sub
 End Class
 
-Public Module AcadPoint
+Friend Module AcadPoint
     ''' <summary>
     ''' X,Y of a point array.
     ''' </summary>

@@ -239,9 +239,8 @@ Public Class Borders
     ''' </summary>
     Public WriteOnly Property LineStyle As XlLineStyle
         Set(value As XlLineStyle)
-            Dim style As XLBorderStyleValues = If(value = XlLineStyle.xlContinuous, XLBorderStyleValues.Thin, XLBorderStyleValues.None)
-            Owner.Style.Border.OutsideBorder = style
-            Owner.Style.Border.InsideBorder = style
+            Owner.Style.Border.OutsideBorder = Border.ToXL(value)
+            Owner.Style.Border.InsideBorder = Border.ToXL(value)
         End Set
     End Property
 
@@ -264,9 +263,13 @@ Public Class Border
 
     Public WriteOnly Property LineStyle As XlLineStyle
         Set(value As XlLineStyle)
-            Owner.XLRange.LastRow().Style.Border.BottomBorder = If(value = XlLineStyle.xlContinuous, XLBorderStyleValues.Thin, XLBorderStyleValues.None)
+            Owner.XLRange.LastRow().Style.Border.BottomBorder = ToXL(value)
         End Set
     End Property
+
+    Friend Shared Function ToXL(value As XlLineStyle) As XLBorderStyleValues
+        Return If(value = XlLineStyle.xlContinuous, XLBorderStyleValues.Thin, XLBorderStyleValues.None)
+    End Function
 End Class
 
 Public Enum XlLineStyle
