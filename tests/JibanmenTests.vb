@@ -7,12 +7,19 @@ Imports WindowsAppJwwJibanmen
 Public Class JibanmenTests
 
     ''' <summary>
+    ''' A form's default instance, My.Forms.FormN, as the program's own code reaches it.
+    ''' </summary>
+    Private Shared Function DefaultInstance(name As String) As Object
+        Dim myProject As Type = GetType(Form1).Assembly.GetType("WindowsAppJwwJibanmen.My.MyProject")
+        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
+        Return forms.GetType().GetProperty(name).GetValue(forms)
+    End Function
+
+    ''' <summary>
     ''' The program's main form, its default instance.
     ''' </summary>
     Private Shared Function MainForm() As Form1
-        Dim myProject As Type = GetType(Form1).Assembly.GetType("WindowsAppJwwJibanmen.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
-        Return forms.GetType().GetProperty("Form1").GetValue(forms)
+        Return DefaultInstance("Form1")
     End Function
 
     ''' <summary>
@@ -42,9 +49,7 @@ Public Class JibanmenTests
     End Function
 
     Private Shared Function DefaultForm4OpenFileDialog() As OpenFileDialog
-        Dim myProject As Type = GetType(Form1).Assembly.GetType("WindowsAppJwwJibanmen.My.MyProject")
-        Dim forms As Object = myProject.GetProperty("Forms", BindingFlags.Static Or BindingFlags.NonPublic).GetValue(Nothing)
-        Dim form4 As Object = forms.GetType().GetProperty("Form4").GetValue(forms)
+        Dim form4 As Object = DefaultInstance("Form4")
         Return form4.GetType().GetProperty("OpenFileDialog1", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form4)
     End Function
 
