@@ -54,16 +54,17 @@ Public Class JibanmenTests
     End Function
 
     ''' <summary>
-    ''' Heights entered and 完了 answered with the Excel box ticked and the given Form4 choice.
+    ''' Heights entered and 完了 answered with the Excel box of the settings form (Form3, or Form8
+    ''' for AutoCAD) ticked and the given Form4 choice.
     ''' </summary>
-    Private Shared Sub CompleteWithExport(d As DialogDriver, form As Form1, exportChoice As String, ParamArray heights() As String)
+    Private Shared Sub CompleteWithExport(d As DialogDriver, form As Form1, settingsForm As String, exportChoice As String, ParamArray heights() As String)
         EnterHeights(form, heights)
         d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
         d.Answer("Form11", Sub(f) DialogDriver.Click(f, "Button1"))
-        d.Answer("Form3", Sub(f)
-                              DialogDriver.Check(f, "CheckBox1")
-                              DialogDriver.Click(f, "Button1")
-                          End Sub)
+        d.Answer(settingsForm, Sub(f)
+                                   DialogDriver.Check(f, "CheckBox1")
+                                   DialogDriver.Click(f, "Button1")
+                               End Sub)
         d.Answer("Form4", Sub(f)
                               DialogDriver.Check(f, exportChoice)
                               DialogDriver.Click(f, "Button1")
@@ -243,7 +244,7 @@ Public Class JibanmenTests
         Dim form As Form1 = StartBehindGate()
         Using d As New DialogDriver
             d.AnswerFile(form.SaveFileDialog1, book)
-            CompleteWithExport(d, form, "RadioButton1", h1, h2, h3, h4)
+            CompleteWithExport(d, form, "Form3", "RadioButton1", h1, h2, h3, h4)
             Assert.Contains("書き出しが完了しました。", d.Messages)
         End Using
         Using wb As New ClosedXML.Excel.XLWorkbook(book)
@@ -275,7 +276,7 @@ Public Class JibanmenTests
                                   DialogDriver.SetText(f, "TextBox2", "C5")
                                   DialogDriver.Click(f, "Button1")
                               End Sub)
-            CompleteWithExport(d, form, "RadioButton2", "1", "2", "2", "1")
+            CompleteWithExport(d, form, "Form3", "RadioButton2", "1", "2", "2", "1")
         End Using
         Using wb As New ClosedXML.Excel.XLWorkbook(book)
             Assert.Equal("keep", wb.Worksheet("表紙").Cell(1, 1).GetString())
@@ -332,17 +333,8 @@ Public Class JibanmenTests
         Dim drawn As String = Captured(Sub()
                                            Using d As New DialogDriver
                                                form.Show()
-                                               EnterHeights(form, "0", "5", "5", "0")
-                                               d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
-                                               d.Answer("Form11", Sub(f) DialogDriver.Click(f, "Button1"))
-                                               d.Answer("Form8", Sub(f)
-                                                                     DialogDriver.Check(f, "CheckBox1")
-                                                                     DialogDriver.Click(f, "Button1")
-                                                                 End Sub)
-                                               d.Answer("Form4", Sub(f) DialogDriver.Click(f, "Button1"))
                                                d.AnswerFile(MainForm().SaveFileDialog1, book)
-                                               DialogDriver.Click(form, "Button2")
-                                               Assert.Empty(d.Unexpected)
+                                               CompleteWithExport(d, form, "Form8", "RadioButton1", "0", "5", "5", "0")
                                            End Using
                                        End Sub)
         Assert.True(form.IsDisposed)
