@@ -39,7 +39,7 @@ Partial Class Form2
         '
         'Button1
         '
-        Me.Button1.Location = New System.Drawing.Point(320, 95)
+        Me.Button1.Location = New System.Drawing.Point(480, 95)
         Me.Button1.Name = "Button1"
         Me.Button1.Size = New System.Drawing.Size(80, 23)
         Me.Button1.TabIndex = 1
@@ -49,7 +49,7 @@ Partial Class Form2
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
-        Me.ClientSize = New System.Drawing.Size(420, 130)
+        Me.ClientSize = New System.Drawing.Size(580, 130)
         Me.Controls.Add(Me.Button1)
         Me.Controls.Add(Me.Label1)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
