@@ -73,6 +73,22 @@ Public Class JibanmenTests
         Assert.Empty(d.Unexpected)
     End Sub
 
+    ''' <summary>
+    ''' Heights entered and 完了 answered to split where Form11 says (at the given level for
+    ''' RadioButton3), with the settings form confirmed.
+    ''' </summary>
+    Private Shared Sub CompleteSplit(d As DialogDriver, form As Form1, choice As String, level As String, ParamArray heights() As String)
+        EnterHeights(form, heights)
+        d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
+        d.Answer("Form11", Sub(f)
+                               DialogDriver.Check(f, choice)
+                               DialogDriver.SetText(f, "TextBox1", level)
+                               DialogDriver.Click(f, "Button1")
+                           End Sub)
+        d.Answer("Form3", Sub(f) DialogDriver.Click(f, "Button1"))
+        DialogDriver.Click(form, "Button2")
+    End Sub
+
     Private Shared Function List(form As Form1) As ListBox
         Return form.Controls.Find("ListBox1", True)(0)
     End Function
@@ -178,19 +194,48 @@ Public Class JibanmenTests
     Public Sub CompleteSplitWritesEachBand(choice As String, h1 As String, h2 As String, h3 As String, h4 As String, bands As Integer)
         Dim form As Form1 = StartBehindGate()
         Using d As New DialogDriver
-            EnterHeights(form, h1, h2, h3, h4)
-            d.Answer("Form10", Sub(f) DialogDriver.Click(f, "Button1"))
-            d.Answer("Form11", Sub(f)
-                                   DialogDriver.Check(f, choice)
-                                   DialogDriver.SetText(f, "TextBox1", "2")
-                                   DialogDriver.Click(f, "Button1")
-                               End Sub)
-            d.Answer("Form3", Sub(f) DialogDriver.Click(f, "Button1"))
-            DialogDriver.Click(form, "Button2")
+            CompleteSplit(d, form, choice, "2", h1, h2, h3, h4)
             Assert.Empty(d.Unexpected)
         End Using
         Dim out As String() = JwcTemp()
         Assert.Equal(bands, {"地盤面①", "地盤面②", "地盤面③"}.Count(Function(b) out.Any(Function(l) l.EndsWith(""""c & b))))
+    End Sub
+
+    ''' <summary>
+    ''' The cut where it falls: on a point that lies on the level to the millimetre, above a
+    ''' fractional lowest point (band ① starts with side 01-02 whole, no sliver), inside a side
+    ''' that falls through the level to a stepped corner (band ① starts at the level), and at
+    ''' both ends of the first cut on band ② (its far end at 7500,15000 gets its ② mark).
+    ''' </summary>
+    <Theory>
+    <InlineData("RadioButton1", "", "1.1", "4.1", "5.1", "1.1", "ch 27775 -760 1 0 "" ( 1.100 + 4.100 ）× 20.000")>
+    <InlineData("RadioButton3", "4.1", "1.1", "4.1", "5.1", "1.1", "ch 27775 -760 1 0 "" ( 1.100 + 4.100 ）× 20.000")>
+    <InlineData("RadioButton3", "3", "0/5", "2/4", "0", "0", "ch 27775 -760 1 0 "" ( 3.000 + 2.000 ）× 6.667")>
+    <InlineData("RadioButton1", "", "0", "2/7", "8", "0", "ch 4500 17875 1 0 ""②")>
+    Public Sub CompleteSplitWritesTheCutWhereItFalls(choice As String, level As String, h1 As String, h2 As String, h3 As String, h4 As String, line As String)
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            CompleteSplit(d, form, choice, level, h1, h2, h3, h4)
+            Assert.Empty(d.Unexpected)
+        End Using
+        Assert.Contains(line, JwcTemp())
+    End Sub
+
+    ''' <summary>
+    ''' Two peaks above the second cut: the second cut can't split the lot, which the code says,
+    ''' and it ends there.
+    ''' </summary>
+    <Theory>
+    <InlineData("RadioButton1", "0", "7", "5", "7")>
+    <InlineData("RadioButton2", "7", "0", "2", "0")>
+    <InlineData("RadioButton3", "0", "7", "5", "7")>
+    Public Sub CompleteSplitWhoseSecondCutFailsOnlySaysSo(choice As String, h1 As String, h2 As String, h3 As String, h4 As String)
+        Dim form As Form1 = StartBehindGate()
+        Using d As New DialogDriver
+            CompleteSplit(d, form, choice, "3", h1, h2, h3, h4)
+            Assert.Equal({"領域を正しく分割できません。" & vbCrLf & "起点の選択を変更して下さい。"}, d.Messages)
+        End Using
+        Assert.True(form.IsDisposed)
     End Sub
 
     <Fact>

@@ -30,6 +30,22 @@ Public Class SumTests
         Assert.Equal("#", out.Last())
     End Sub
 
+    ''' <summary>
+    ''' Building 1's label has no area beside it and is left out; the row of building 2, which
+    ''' has no number, takes nothing of it.
+    ''' </summary>
+    <Fact>
+    Public Sub JwcadModeLeavesOutALabelWithoutItsTwoValues()
+        FreshModule(GetType(Hairetsu))
+        LayJwcTemp(SampleLines("jwc_temp_002.txt").Where(Function(l) l <> "ch 3000 0 1 0 ""150.000000" AndAlso l <> "ch 20000 5000 1 0 ""2").ToArray())
+        RunSum(New Form1)
+
+        Dim out As String() = JwcTemp()
+        Assert.Contains("ch 2150 -760 1 0 ""40.000", out)
+        Assert.DoesNotContain(out, Function(l) l.StartsWith("ch 600 -760 "))
+        Assert.Contains(out, Function(l) l.EndsWith("""設計GL - 0.500 m"))
+    End Sub
+
     <Fact>
     Public Sub JwcadModeWithNoTextSaysSo()
         FreshModule(GetType(Hairetsu))

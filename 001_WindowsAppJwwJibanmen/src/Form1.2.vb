@@ -219,6 +219,7 @@ Partial Public Class Form1
                                             MessageBox.Show("領域を正しく分割できません。" & vbCrLf & "起点の選択を変更して下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                             Call Purge()
                                             Me.Close()
+                                            Exit Sub
                                         End If
                                         Call MaxLng(stLine2, 2)
                                         Call MaxLng(stLine3, 3)
@@ -297,6 +298,7 @@ Partial Public Class Form1
                                             MessageBox.Show("領域を正しく分割できません。" & vbCrLf & "起点の選択を変更して下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                             Call Purge()
                                             Me.Close()
+                                            Exit Sub
                                         End If
                                         Call MaxLng(stLine2, 2)
                                         Call MaxLng(stLine3, 3)
@@ -408,6 +410,7 @@ Partial Public Class Form1
                                             MessageBox.Show("領域を正しく分割できません。" & vbCrLf & "起点の選択を変更して下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Warning)
                                             Call Purge()
                                             Me.Close()
+                                            Exit Sub
                                         End If
                                         Call MaxLng(stLine2, 2)
                                         Call MaxLng(stLine3, 3)

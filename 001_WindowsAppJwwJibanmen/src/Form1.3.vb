@@ -57,16 +57,17 @@ Partial Public Class Form1
         Dim PtX1_1, PtY1_1, PtX2_1, PtY2_1, PtX1_2, PtY1_2, PtX2_2, PtY2_2 As Double
         Dim Length, OrgLength As Double
 
-        ' Heights are converted from millimetres to metres above sMinHgt. The first match is where
+        ' Heights are converted from millimetres to metres above sMinHgt, rounded to the
+        ' millimetre so that a point on the 3 m level compares equal to 3. The first match is where
         ' the boundary reaches the 3 m level. SptMnr 3 puts the split at the line's end point, and
         ' SptMnr 2 puts it inside the line.
         For i = 0 To TrapeNummer
 
-            StHgt = stttrape(i).StHgt / 1000 - sMinHgt
-            EnHgt = stttrape(i).EnHgt / 1000 - sMinHgt
-            SameEnHgt = stttrape(i).SameEnHgt / 1000 - sMinHgt
+            StHgt = Math.Round(stttrape(i).StHgt / 1000 - sMinHgt, 3)
+            EnHgt = Math.Round(stttrape(i).EnHgt / 1000 - sMinHgt, 3)
+            SameEnHgt = Math.Round(stttrape(i).SameEnHgt / 1000 - sMinHgt, 3)
             PreHgt = stttrape(i).PreHgt / 1000
-            AftHgt = stttrape(i).AftHgt / 1000 - sMinHgt
+            AftHgt = Math.Round(stttrape(i).AftHgt / 1000 - sMinHgt, 3)
 
             If EnHgt < 3 And SameEnHgt = 3 Then
                 FstNum = i
@@ -95,9 +96,9 @@ Partial Public Class Form1
         ' at the line's start point, and SptRnn 2 splits inside the line.
         For i = FstNum + 1 To TrapeNummer
 
-            StHgt = stttrape(i).StHgt / 1000 - sMinHgt
-            EnHgt = stttrape(i).EnHgt / 1000 - sMinHgt
-            SameStHgt = stttrape(i).SameStHgt / 1000 - sMinHgt
+            StHgt = Math.Round(stttrape(i).StHgt / 1000 - sMinHgt, 3)
+            EnHgt = Math.Round(stttrape(i).EnHgt / 1000 - sMinHgt, 3)
+            SameStHgt = Math.Round(stttrape(i).SameStHgt / 1000 - sMinHgt, 3)
             PreHgt = stttrape(i).PreHgt / 1000
 
             If SameStHgt >= 3 And StHgt < 3 Then
@@ -145,7 +146,8 @@ Partial Public Class Form1
                 OrgLength = stttrape(i).Lngth
 
 
-                If i = LineNumber + 1 Then
+                ' Line 0 is placed at i = 0 when the walk starts on it, else at its second copy.
+                If (i = LineNumber + 1 And FstNum > 0) Or i = 0 Then
                     iFrstNum = i_1
                 End If
 
@@ -154,19 +156,19 @@ Partial Public Class Form1
                     If SptMnr = 3 Then
                         'FstNum側が3mを上回ってる場合の処理
 
-                        If EnHgt < StHgt AndAlso StHgt - EnHgt > 3000 Then
+                        If EnHgt < StHgt AndAlso StHgt > 3000 + sMinHgt * 1000 Then
                             Dim dHgt1_1 As Double
                             Dim dHgt1_2 As Double
 
-                            ' Only the part within 3000 above the end height is kept. For example,
-                            ' StHgt 5000 and EnHgt 1000 give a fraction of 1000 / 4000, so the
-                            ' kept part starts a quarter of the way along, at height 4000.
-                            dHgt1_1 = StHgt - EnHgt - 3000
+                            ' Only the part below the split level is kept. For example, StHgt 5000,
+                            ' EnHgt 2000 and sMinHgt 0 give a fraction of 2000 / 3000, so the kept
+                            ' part starts two thirds of the way along, at height 3000.
+                            dHgt1_1 = StHgt - (3000 + sMinHgt * 1000)
                             dHgt1_2 = StHgt - EnHgt
                             PtX1_2 = (PtX1_1 + (PtX2_1 - PtX1_1) * dHgt1_1 / dHgt1_2)
                             PtY1_2 = (PtY1_1 + (PtY2_1 - PtY1_1) * dHgt1_1 / dHgt1_2)
 
-                            Hairetsu.stTrape1_1(i_1).StHgt = EnHgt + 3000
+                            Hairetsu.stTrape1_1(i_1).StHgt = 3000 + sMinHgt * 1000
                             Hairetsu.stTrape1_1(i_1).EnHgt = EnHgt
 
                             Hairetsu.stLIneSp1_1(i_1).StPoint.ptX = PtX1_2

@@ -77,13 +77,14 @@ Partial Public Class Form1
         Next
         ' Finds the first segment where the profile drops to the split level. iTopSpec 3 means it
         ' meets the level at the segment end, and 2 means it crosses inside the segment. Heights
-        ' are stored in millimetres and sMaxHgt is in metres, hence the division by 1000.
+        ' are stored in millimetres and sMaxHgt is in metres, hence the division by 1000; the
+        ' differences are rounded to the millimetre so that a point on the level equals -3.
         For i = 0 To iLnMaxNDoubs
-            dCrossStHgt = stTrape1_12(i).StHgt / 1000 - sMaxHgt
-            dCrossEdHgt = stTrape1_12(i).EnHgt / 1000 - sMaxHgt
-            dCrossSameEnHgt = stTrape1_12(i).SameEnHgt / 1000 - sMaxHgt
+            dCrossStHgt = Math.Round(stTrape1_12(i).StHgt / 1000 - sMaxHgt, 3)
+            dCrossEdHgt = Math.Round(stTrape1_12(i).EnHgt / 1000 - sMaxHgt, 3)
+            dCrossSameEnHgt = Math.Round(stTrape1_12(i).SameEnHgt / 1000 - sMaxHgt, 3)
             dCrossPreHgt = stTrape1_12(i).PreHgt / 1000
-            dCrossAftHgt = stTrape1_12(i).AftHgt / 1000 - sMaxHgt
+            dCrossAftHgt = Math.Round(stTrape1_12(i).AftHgt / 1000 - sMaxHgt, 3)
 
             If dCrossEdHgt > -3 And dCrossSameEnHgt = aCrossLine Then
                 iTopNum = i : iTopSpec = 3 : iCount = 1 : Exit For
@@ -99,9 +100,9 @@ Partial Public Class Form1
         ' iBtmSpec 1 at the segment start, 2 inside the segment. iCount reaches 2 only when both
         ' crossings are found. If no top is found, iTopNum stays 0 and iCount can reach at most 1.
         For i = iTopNum + 1 To iLnMaxNDoubs
-            dCrossStHgt = stTrape1_12(i).StHgt / 1000 - sMaxHgt
-            dCrossEdHgt = stTrape1_12(i).EnHgt / 1000 - sMaxHgt
-            dCrossSameStHgt = stTrape1_12(i).SameStHgt / 1000 - sMaxHgt
+            dCrossStHgt = Math.Round(stTrape1_12(i).StHgt / 1000 - sMaxHgt, 3)
+            dCrossEdHgt = Math.Round(stTrape1_12(i).EnHgt / 1000 - sMaxHgt, 3)
+            dCrossSameStHgt = Math.Round(stTrape1_12(i).SameStHgt / 1000 - sMaxHgt, 3)
             dCrossPreHgt = stTrape1_12(i).PreHgt / 1000
 
             If dCrossSameStHgt <= aCrossLine And dCrossStHgt > aCrossLine Then
@@ -132,19 +133,20 @@ Partial Public Class Form1
                 dCrossLength = stTrape1_12(i).Lngth
 
                 ' This is recorded before segment i is stored, so iFrstNum is the upper-set
-                ' position at which original segment 0 would be placed.
-                If i = iLnMaxN + 1 Then
+                ' position at which original segment 0 would be placed: at i = 0 when the scan
+                ' starts on it, else at its second copy.
+                If (i = iLnMaxN + 1 And iTopNum > 0) Or i = 0 Then
                     iFrstNum = iCountUpNum
                 End If
                 If i = iTopNum Then
                     If iTopSpec = 3 Then
-                        ' When the segment rises more than 3000 mm, only its top 3000 mm is kept.
-                        ' Start 1000 and end 5000 give a cut a quarter of the way along, with the
-                        ' kept part starting at height 2000.
-                        If dCrossEdHgt > dCrossStHgt AndAlso dCrossEdHgt - dCrossStHgt > 3000 Then
-                            dSepStHgt = dCrossEdHgt - dCrossStHgt - 3000
+                        ' When the segment rises from below the split level, only the part above
+                        ' it is kept. Start 1000, end 5000 and sMaxHgt 5 give a cut a quarter of
+                        ' the way along, with the kept part starting at height 2000.
+                        If dCrossEdHgt > dCrossStHgt AndAlso dCrossStHgt < -3000 + sMaxHgt * 1000 Then
+                            dSepStHgt = -3000 + sMaxHgt * 1000 - dCrossStHgt
                             dSepEdHgt = dCrossEdHgt - dCrossStHgt
-                            Hairetsu.stTrape1_1(iCountUpNum).StHgt = dCrossEdHgt - 3000
+                            Hairetsu.stTrape1_1(iCountUpNum).StHgt = -3000 + sMaxHgt * 1000
                             Hairetsu.stTrape1_1(iCountUpNum).EnHgt = dCrossEdHgt
                             dCPt0 = stPt0 + (edPt0 - stPt0) * dSepStHgt / dSepEdHgt
                             dCPt1 = stPt1 + (edPt1 - stPt1) * dSepStHgt / dSepEdHgt

@@ -20,7 +20,7 @@ Partial Public Class Form1
         Dim stTrape1() As Hairetsu.Trape
         Dim dLng, dKizLng As Double
         Dim dWkSH, dWkEH, dWkP, dWkA As Double
-        Dim dSepLbl As String                                           '入力地盤面の高さ
+        Dim dSepLbl As Double                                           '入力地盤面の高さ
 
         '○処理----------------------------------------------------------------------
         iKosu = UBound(stLine)
@@ -34,7 +34,7 @@ Partial Public Class Form1
         ReDim stTrape1_2(iKosu2)
 
         '高さを設定
-        dSepLbl = dAnyLbl - sMinHgt
+        dSepLbl = Math.Round(dAnyLbl - sMinHgt, 3)
 
         '断面数を２倍[2020/04/20]
         For ii = 0 To iKosu
@@ -71,12 +71,13 @@ Partial Public Class Form1
         ' other rising cases.
         For ii = 0 To iKosu2
             ' Stored heights are divided by 1000 and offset by sMinHgt so they are compared with
-            ' dSepLbl, which is dAnyLbl relative to the same minimum.
-            dHeightS1 = stTrape1(ii).StHgt / 1000 - sMinHgt
-            dHeightE1 = stTrape1(ii).EnHgt / 1000 - sMinHgt
-            dHeightSS2 = stTrape1(ii).SameEnHgt / 1000 - sMinHgt
+            ' dSepLbl, which is dAnyLbl relative to the same minimum; both are rounded to the
+            ' millimetre so that a point on the level compares equal to it.
+            dHeightS1 = Math.Round(stTrape1(ii).StHgt / 1000 - sMinHgt, 3)
+            dHeightE1 = Math.Round(stTrape1(ii).EnHgt / 1000 - sMinHgt, 3)
+            dHeightSS2 = Math.Round(stTrape1(ii).SameEnHgt / 1000 - sMinHgt, 3)
             dHeightES2 = stTrape1(ii).PreHgt / 1000
-            dHeightA3 = stTrape1(ii).AftHgt / 1000 - sMinHgt
+            dHeightA3 = Math.Round(stTrape1(ii).AftHgt / 1000 - sMinHgt, 3)
 
             If dHeightE1 < dSepLbl And dHeightSS2 = dSepLbl Then
                 iFlg1 = ii
@@ -104,9 +105,9 @@ Partial Public Class Form1
         ' The downward crossing is searched only after iFlg1. If the first search found nothing,
         ' iKosu1 can reach at most 1, and the error branch below runs.
         For ii = iFlg1 + 1 To iKosu2
-            dHeightS1 = stTrape1(ii).StHgt / 1000 - sMinHgt
-            dHeightE1 = stTrape1(ii).EnHgt / 1000 - sMinHgt
-            dHeightSS2 = stTrape1(ii).SameStHgt / 1000 - sMinHgt
+            dHeightS1 = Math.Round(stTrape1(ii).StHgt / 1000 - sMinHgt, 3)
+            dHeightE1 = Math.Round(stTrape1(ii).EnHgt / 1000 - sMinHgt, 3)
+            dHeightSS2 = Math.Round(stTrape1(ii).SameStHgt / 1000 - sMinHgt, 3)
             dHeightES2 = stTrape1(ii).PreHgt / 1000
             If dHeightSS2 >= dSepLbl And dHeightS1 < dSepLbl Then
                 iFlg3 = ii
@@ -146,9 +147,9 @@ Partial Public Class Form1
                 dHeightE1 = stTrape1(ii).EnHgt
                 dKizLng = stTrape1(ii).Lngth
 
-                If ii = iKosu + 1 Then          '前の高さと後の高さを記録するために必要なため継続。[2020/03/18]
-                    ' iFirst here is the number of stLIneSp1_1 entries written before the loop
-                    ' entered the second copy of the segments.
+                If (ii = iKosu + 1 And iFlg1 > 0) Or ii = 0 Then          '前の高さと後の高さを記録するために必要なため継続。[2020/03/18]
+                    ' iFirst here is the number of stLIneSp1_1 entries written before segment 0
+                    ' is stored: at ii = 0 when the loop starts on it, else at its second copy.
                     iFrstNum = iFirst
                 End If
 
@@ -156,15 +157,14 @@ Partial Public Class Form1
 
                     If iFlg2 = 3 Then               'iflg2=3の処理。地面と交わることの含まない処理 [2020/03/19]
                         '地盤高スタート点が地盤面より上に来る場合
-                        If dHeightE1 < dHeightS1 AndAlso (dHeightS1 - dHeightE1) > dSepLbl * 1000 Then
-                            ' The crossing is measured down from the start by (S - E -
-                            ' dSepLbl*1000) of the drop, so the new start sits dSepLbl*1000 above
-                            ' the end height, not at the absolute split height. For example,
-                            ' S=5000, E=1000 and dSepLbl=2 give (4000-2000)/4000 = 0.5, the
-                            ' midpoint, with a start height of 3000.
-                            dPointMX = dPointSX + (dPointEX - dPointSX) * (dHeightS1 - dHeightE1 - dSepLbl * 1000) / (dHeightS1 - dHeightE1)
-                            dPointMY = dPointSY + (dPointEY - dPointSY) * (dHeightS1 - dHeightE1 - dSepLbl * 1000) / (dHeightS1 - dHeightE1)
-                            stTrape1_1(iFirst).StHgt = dHeightE1 + dSepLbl * 1000
+                        If dHeightE1 < dHeightS1 AndAlso dHeightS1 > (dSepLbl) * 1000 + sMinHgt * 1000 Then
+                            ' The crossing is measured down from the start by (S - split height)
+                            ' of the drop, so the new start sits at the absolute split height. For
+                            ' example, S=5000, E=1000, dSepLbl=2 and sMinHgt=1 give
+                            ' (5000-3000)/4000 = 0.5, the midpoint, with a start height of 3000.
+                            dPointMX = dPointSX + (dPointEX - dPointSX) * (dHeightS1 - ((dSepLbl) * 1000 + sMinHgt * 1000)) / (dHeightS1 - dHeightE1)
+                            dPointMY = dPointSY + (dPointEY - dPointSY) * (dHeightS1 - ((dSepLbl) * 1000 + sMinHgt * 1000)) / (dHeightS1 - dHeightE1)
+                            stTrape1_1(iFirst).StHgt = (dSepLbl) * 1000 + sMinHgt * 1000
                             stTrape1_1(iFirst).EnHgt = dHeightE1
                             stLIneSp1_1(iFirst).StPoint.ptX = dPointMX
                             stLIneSp1_1(iFirst).StPoint.ptY = dPointMY

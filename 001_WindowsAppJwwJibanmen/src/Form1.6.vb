@@ -259,6 +259,7 @@ Partial Public Class Form1
                             xls.ExcelOpen()
                         Else
                             Form4.ShowDialog()
+                            Form4.GetFlg(i)
                             If i = 1 Then
                                 Dim xls As New ExcelWork
                                 xls.ExcelNew()
@@ -318,7 +319,7 @@ Partial Public Class Form1
                     sTextH = 500
                     sArrayD(0) = sTextH
                 Else
-                    sTextH = Single.Parse(frmDialog8.TextBox3.Text)
+                    sTextH = Val(frmDialog8.TextBox3.Text)
                     sArrayD(0) = sTextH
                 End If
                 If frmDialog8.CheckBox1.Checked Then
@@ -452,6 +453,7 @@ Partial Public Class Form1
                             xls.ExcelOpen()
                         Else
                             Form4.ShowDialog()
+                            Form4.GetFlg(i)
                             If i = 1 Then
                                 Dim xls As New ExcelWork
                                 xls.ExcelNew()

@@ -429,9 +429,8 @@ Partial Public Class Form1
                         Dim ExcelReader As New ExcelWork()
                         ExcelReader.ExcelNew()
                     ElseIf iFlag = 2 Then
-                        ' Cancelling the file dialog shows Form4. Because iFlag is not read again
-                        ' and is still 2, the file dialog is then offered once more, and a second
-                        ' cancel skips the export.
+                        ' Cancelling the file dialog shows Form4 again and reads the new choice;
+                        ' a second cancel of the file dialog skips the export.
                         If Form4.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                             Dim Sheet As String
                             Dim TopCell As String
@@ -445,6 +444,7 @@ Partial Public Class Form1
                             ExcelReader.ExcelOpen()
                         Else
                             Form4.ShowDialog()
+                            Form4.GetFlg(iFlag)
                             If iFlag = 1 Then
                                 Dim ExcelReader As New ExcelWork()
                                 ExcelReader.ExcelNew()
@@ -487,13 +487,12 @@ Partial Public Class Form1
 
         Else
             ''桁数と単位を指定
-            frmDialog8.ShowDialog()
-
             frmDialog8.CheckBox2.Checked = False
             frmDialog8.Label13.Visible = False
             frmDialog8.CheckBox2.Enabled = False
             frmDialog8.TextBox7.Text = ""
             frmDialog8.TextBox7.Enabled = False
+            frmDialog8.ShowDialog()
 
             iBldNum = 0
 
@@ -511,18 +510,17 @@ Partial Public Class Form1
                 ReDim sArrayD(3)
 
                 ' Val returns 0 for empty, zero or non-numeric text, which selects the default of
-                ' 500. Other text goes to Single.Parse, which uses the current culture and raises
-                ' an exception on input Val only partly reads, such as "500mm".
+                ' 500. Other text is read by Val too, so "500mm" gives 500.
                 If Val(frmDialog8.TextBox3.Text) = 0 Then
                     MessageBox.Show("文字の高さは規定値の500とします。", "注意")
                     sTextH = 500
                     sArrayD(0) = CStr(sTextH)
                 Else
-                    sTextH = Single.Parse(frmDialog8.TextBox3.Text)
+                    sTextH = Val(frmDialog8.TextBox3.Text)
                     sArrayD(0) = CStr(sTextH)
                 End If
 
-                If frmDialog3.CheckBox1.Checked = True Then
+                If frmDialog8.CheckBox1.Checked = True Then
                     sArrayD(1) = CStr(True)
                 Else
                     sArrayD(1) = CStr(False)
@@ -814,6 +812,7 @@ Partial Public Class Form1
                             ExcelReader.ExcelOpen()
                         Else
                             Form4.ShowDialog()
+                            Form4.GetFlg(iFlag)
                             If iFlag = 1 Then
                                 Dim ExcelReader As New ExcelWork()
                                 ExcelReader.ExcelNew()

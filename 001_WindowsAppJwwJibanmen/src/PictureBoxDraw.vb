@@ -107,7 +107,7 @@ Public Class PictureBoxDraw
             dlt = 700
         ElseIf dlt < 800 Then
             dlt = 800
-        Else
+        ElseIf dlt < 1000 Then
             dlt = 1000
         End If
         '20221117ここまで
@@ -153,12 +153,15 @@ Public Class PictureBoxDraw
                 g.DrawString(String1, fnt, Brushes.Black, stlnX + 7, stlnY - 17)     '太さと大きさ
                 g.DrawEllipse(pen2, stlnX + 7 - 4, stlnY - 17 - 3, 28, 21)
             End If
+            pen.Dispose() : pen2.Dispose() : fnt.Dispose() : fnt2.Dispose()
 
         Next
 
-        ' Only the Graphics is disposed here, because the bitmap becomes the picture's image.
+        ' Only the Graphics is disposed here, because the bitmap becomes the picture's image; the
+        ' image it replaces is disposed.
         g.Dispose()
 
+        If MyPictureBox.Image IsNot Nothing Then MyPictureBox.Image.Dispose()
         MyPictureBox.Image = bmpTemp
     End Sub
 

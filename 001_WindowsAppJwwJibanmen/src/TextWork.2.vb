@@ -398,9 +398,9 @@ Partial Public Class TextWork
         WkY6 = 0
 
         iNumEnd = 0
-        ' Every origin is added to the sums, but only those with both x and y non-zero are
-        ' counted, so a point such as (0, 5) still adds to the sums. Example: (10, 20), (30, 40)
-        ' and (0, 5) give sums 40 and 65, count 2, centre (20, 32.5).
+        ' Every origin is added to the sums, and all but a point at (0, 0), which adds nothing,
+        ' are counted. Example: (10, 20), (30, 40) and (0, 5) give sums 40 and 65, count 3,
+        ' centre (13.333, 21.667).
         For I = 0 To UBound(stMidashi)
 
             WkX1 = stPolyline(I).ptX
@@ -408,15 +408,15 @@ Partial Public Class TextWork
             WkX6 = WkX6 + WkX1
             WkY6 = WkY6 + WkY1
 
-            If WkX1 <> 0 And WkY1 <> 0 Then
+            If WkX1 <> 0 Or WkY1 <> 0 Then
                 iNumEnd = iNumEnd + 1
             End If
 
         Next
 
 
-        ' This needs at least two headings and a positive building number. If every origin has a
-        ' zero coordinate, iNumEnd is 0, and the Double division gives infinity or NaN rather than
+        ' This needs at least two headings and a positive building number. If every origin is
+        ' at (0, 0), iNumEnd is 0, and the Double division gives infinity or NaN rather than
         ' an exception.
         If UBound(stMidashi) > 0 And iBldNum > 0 Then
 

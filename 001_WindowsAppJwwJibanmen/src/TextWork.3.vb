@@ -327,8 +327,7 @@ Partial Public Class TextWork
             Hairetsu.sArrayJ(iCnt) = "ch" & " " & dCx & " " & dCy & " " & dTW & " " & dTH & " " & """" & sName
             ReDim Preserve Hairetsu.sArrayJ(iCnt + 1)
         Next
-        ' Every polyline point adds to the sums, but only points with both coordinates nonzero add
-        ' to iCntr. The centre "①" is written only when there is more than one heading.
+        ' Every polyline point adds to the sums, and all but a point at (0, 0) add to iCntr. The centre "①" is written only when there is more than one heading.
         dTx2 = 0
         dTy2 = 0
         iCntr = 0
@@ -337,7 +336,7 @@ Partial Public Class TextWork
             dTy1 = stPolyline1(I).ptY
             dTx2 = dTx2 + dTx1
             dTy2 = dTy2 + dTy1
-            If (dTx1 = 0) Or (dTy1 = 0) Then
+            If (dTx1 = 0) And (dTy1 = 0) Then
 
             Else
                 iCntr = iCntr + 1

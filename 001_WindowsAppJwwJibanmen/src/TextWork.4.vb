@@ -537,7 +537,7 @@ Partial Public Class TextWork
 
             ' A point at the origin adds nothing to the sums and is left out of the count, so the
             ' average is taken over the rest.
-            If Lx1 <> 0 And Ly1 <> 0 Then
+            If Lx1 <> 0 Or Ly1 <> 0 Then
                 iAveCount = iAveCount + 1
             End If
 

@@ -381,9 +381,9 @@ Partial Public Class TextWork
             Sy = Hairetsu.stPolyline3(i).ptY
             aveX = aveX + Sx
             aveY = aveY + Sy
-            ' Points with an x or y of exactly zero still add to the sums but are not counted in
-            ' j. With j = 0 the Double division gives Infinity or NaN rather than an exception.
-            If Sx <> 0 And Sy <> 0 Then j = j + 1
+            ' A point at (0, 0) adds nothing to the sums and is not counted in j. With j = 0 the
+            ' Double division gives Infinity or NaN rather than an exception.
+            If Sx <> 0 Or Sy <> 0 Then j = j + 1
         Next i
 
         ' The centre marker is written only when there are at least two sections.

@@ -68,6 +68,8 @@ Partial Public Class TextWork
             '***************************************************
             '配置点設定表示
             '***************************************************
+            ' A cancelled pick raises an error, which goes to EXERR like any failure below.
+            On Error GoTo EXERR
             Form9.Show()
             ' The picked point offsets only the elevation views and the table. Boxes, leaders and
             ' side lengths are drawn at the plan coordinates held in stPolyline and stLine.
@@ -387,10 +389,9 @@ FOUT_ABT:
             SumX = SumX + StPosX
             SumY = SumY + StPosY
 
-            ' A vertex with either coordinate exactly 0 still adds to the sums but not to the
-            ' count. If none qualify, iPosNum is 0 and the Double division gives Infinity or NaN
-            ' instead of raising.
-            If (StPosX <> 0) And (StPosY <> 0) Then iPosNum = iPosNum + 1
+            ' A vertex at (0, 0) adds nothing to the sums and is not counted. If none qualify,
+            ' iPosNum is 0 and the Double division gives Infinity or NaN instead of raising.
+            If (StPosX <> 0) Or (StPosY <> 0) Then iPosNum = iPosNum + 1
 
         Next
 
@@ -1048,8 +1049,9 @@ FOUT_Table:
 
 EXERR:
 
-        ' Shown for every failure after the handler is set. The drawing keeps whatever was added
-        ' before the error.
+        ' Shown for every failure after the handler is set, once the pick prompt is closed. The
+        ' drawing keeps whatever was added before the error.
+        Form9.Close()
         MessageBox.Show("出力エラーです。画面は度１度のみクリックして下さい。", "エラー", MessageBoxButtons.OK, MessageBoxIcon.Stop)
 
         Exit Sub

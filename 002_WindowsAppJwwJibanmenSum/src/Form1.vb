@@ -105,6 +105,12 @@ Public Class Form1
 
         Call TextIn()
 
+        ' With no row kept there is no table: the drawing is left as it is.
+        If UBound(stShukei) < 0 Then
+            Me.Close()
+            Exit Sub
+        End If
+
         ' False (0) means file mode.
         If ACADflg = 0 Then
             ' The table goes to the group, layer and line colour that the file gives.
@@ -504,10 +510,12 @@ Public Class Form1
                     '本文の処理
                     If TotalCount = 2 Then
                         ' A row is kept only when exactly two texts matched. Otherwise i2 does not
-                        ' move and the next label reuses the same slot. iTblNum and i2 always
-                        ' advance together.
+                        ' move, and the slot is cleared for the next label to reuse. iTblNum and
+                        ' i2 always advance together.
                         iTblNum += 1
                         i2 += 1
+                    Else
+                        stShukei(i2) = Nothing
                     End If
 
                 End If
