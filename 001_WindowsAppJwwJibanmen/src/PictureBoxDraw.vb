@@ -115,6 +115,14 @@ Public Class PictureBoxDraw
         X0 = ochix / dlt - Picw
         Y0 = ochiy / dlt - Pich
 
+        'ペンを生成
+        Dim pen As New Pen(Color.Blue, 1)
+        Dim pen2 As New Pen(Color.Red, 1)
+        Dim fnt As Font                  'フォント
+        Dim fnt2 As Font                  'フォント
+        fnt = New Font("ＭＳ Ｐゴシック", 12)
+        fnt2 = New Font("ＭＳ Ｐゴシック", 10)
+
         For i = 0 To UBound(Hairetsu.stLine)
 
             stX = Hairetsu.stLine(i).StPoint.ptX
@@ -132,19 +140,11 @@ Public Class PictureBoxDraw
             enlnX = enlnX / dlt - X0
             enlnY = enlnY / dlt - Y0
 
-            'ペンを生成
-            Dim pen As New Pen(Color.Blue, 1)
-            Dim pen2 As New Pen(Color.Red, 1)
-
             ' Numbers start at 01, and above 99 the label gets three digits.
             String1 = Format(i + 1, "00")
 
             'PictureBox上に描画
             g.DrawLine(pen, stlnX, stlnY, enlnX, enlnY)
-            Dim fnt As Font                  'フォント
-            Dim fnt2 As Font                  'フォント
-            fnt = New Font("ＭＳ Ｐゴシック", 12)
-            fnt2 = New Font("ＭＳ Ｐゴシック", 10)
             '20221117ここから修正　文字・○の太さと大きさを変えるため
             If dlt > 150 Then
                 g.DrawString(String1, fnt2, Brushes.Black, stlnX + 5, stlnY - 12)     '太さと大きさ
@@ -153,13 +153,13 @@ Public Class PictureBoxDraw
                 g.DrawString(String1, fnt, Brushes.Black, stlnX + 7, stlnY - 17)     '太さと大きさ
                 g.DrawEllipse(pen2, stlnX + 7 - 4, stlnY - 17 - 3, 28, 21)
             End If
-            pen.Dispose() : pen2.Dispose() : fnt.Dispose() : fnt2.Dispose()
 
         Next
 
-        ' Only the Graphics is disposed here, because the bitmap becomes the picture's image; the
-        ' image it replaces is disposed.
+        ' The Graphics, pens and fonts are disposed here; the bitmap becomes the picture's image,
+        ' and the image it replaces is disposed.
         g.Dispose()
+        pen.Dispose() : pen2.Dispose() : fnt.Dispose() : fnt2.Dispose()
 
         If MyPictureBox.Image IsNot Nothing Then MyPictureBox.Image.Dispose()
         MyPictureBox.Image = bmpTemp
