@@ -11,7 +11,7 @@ Partial Public Class Form1
     ''' split the lot and builds two or three height bands; otherwise it builds one region.
     ''' </summary>
     Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
-        Dim i, iUbound, j As Integer
+        Dim i, iUbound As Integer
         Dim dStPntX, dStPntY, dEnPntX, dEnPntY As Double
         Dim sMsg As String = ""
         Dim iFlag As Integer = 0

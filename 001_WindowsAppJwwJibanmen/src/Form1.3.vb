@@ -54,7 +54,7 @@ Partial Public Class Form1
         Dim FstNum, ScndNum As Integer
         Dim SptMnr, SptRnn, SptCnt As Integer
         Dim i_1, i_2 As Integer
-        Dim PtX1_1, PtY1_1, PtX2_1, PtY2_1, PtX1_2, PtY1_2, PtX2_2, PtY2_2 As Double
+        Dim PtX1_1, PtY1_1, PtX2_1, PtY2_1, PtX1_2, PtY1_2 As Double
         Dim Length, OrgLength As Double
 
         ' Heights are converted from millimetres to metres above sMinHgt, rounded to the

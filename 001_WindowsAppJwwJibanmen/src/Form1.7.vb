@@ -14,19 +14,13 @@ Partial Public Class Form1
 
         Dim sGL As String
         Dim iDirFlg As Integer
-        Dim AvrGL As Double
-        Dim sWord As String
 
-        Dim KijunCnt As Integer
         Dim BasePos As String
         Dim DirectionRad As Single
-        Dim TP As Point
         Dim TextHeight As Double
         Dim i As Integer
         Dim VertCnt1 As Integer    'ポリライン上の座標数（左側）-1
-        Dim VertCnt1a As Integer
         Dim VertCnt2 As Integer    'ポリライン上の座標数（右側）-1
-        Dim VertCnt2a As Integer    'ポリライン上の座標数（右側）-1
 
         Dim VertCnt3 As Integer    '道路基本ポリライン上の座標数（右側）-1
 

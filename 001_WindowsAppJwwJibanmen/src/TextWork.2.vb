@@ -6,30 +6,12 @@ Imports System.Text
 Partial Public Class TextWork
 
     Public Sub TextOut()
-        Dim In_Lng As Integer
-        Dim Cnt As Integer
-        Dim Substr As String
-        Dim Substr2 As String
-        Dim Substr3 As String
-        Dim Substr4 As String
-        Dim Substr5 As String
-        Dim Substr6 As String
         Dim In_Data(3) As Double
         Dim FindRng(9) As String
         Dim EachRng(9) As String
         Dim EachLngth(9) As Integer
 
-        Dim D_Max_X As Double
-        Dim D_Min_X As Double
-        Dim iLayer As Integer
-        Dim iLvl1Cpy As Integer
-        Dim iLvl2Cpy As Integer
-        Dim iCalcNum As Integer
-        Dim iFlgCpy As Integer
-        Dim iNumSta As Integer
         Dim iNumEnd As Integer
-        Dim iRadio As Integer
-        Dim iCntLyr As Integer
         Dim iLyrCpy As Integer
 
         '個別
@@ -45,51 +27,17 @@ Partial Public Class TextWork
         Dim WkY5 As Double
         Dim WkX6 As Double
         Dim WkY6 As Double
-        Dim WkR1 As Double
-        Dim WkHoko As Double
-        Dim WkRem As Double
-        Dim Num_Row As Integer
-        Dim Num_Cnm As Integer
-        Dim Bui_X As Double
-        Dim Bui_Y As Double
-        Dim No_So As Integer
-        Dim So_Line As String
-        Dim Lngt_X As Double
-        Dim Lngt_Y As Double
-        Dim Hyousoku As Double
         Dim WkAngleX As Double
         Dim WkAngleY As Double
-        Dim iRowNumSta As Integer
-        Dim iRowNumEnd As Integer
         Dim iBngflg As Integer
-        Dim TblDnyukGL As Integer
-        Dim TblAgeGL As Integer
-        Dim TblJogeGL As Integer
-        Dim Tbl_GL_2 As Integer
-        Dim GL_A02 As Integer
-        Dim GL_A03 As Integer
-        Dim d_idou As Double
-        Dim d_sa_h As Double
-        Dim dSuutiG As Double
-        Dim fKosuu As Single
-        Dim dKakudo As Double
         Dim str_kakudo As String
-        Dim TxtDgr As String
         Dim iManNengou As Integer
-        '貫
-        Dim Kan_Rect_sx As Integer
-        Dim Kan_Rect_sy As Integer
-        Dim Kan_Rect_ex As Integer
-        Dim Kan_Rect_ey As Integer
 
         Dim ibl As Integer '配列数を保持
         Dim TrpCmd As String
         Dim irr As Integer
         Dim I As Integer
         Dim ArrI As String
-        Dim iAveRow As Integer
-        Dim basex As Double
-        Dim ibug As Integer
         Dim iLastRow As Integer
         Dim AveRowAdjust As Single
         Dim fYukiR As Single
@@ -149,7 +97,6 @@ Partial Public Class TextWork
         sArrayJ(iBngflg) = "cn" & iCngTxtType
 
         '****************
-        Dim iZeroNum As Integer
 
         iBngflg = 0 '0クリア
         ibl = UBound(sArrayJ, 1)
@@ -289,7 +236,6 @@ Partial Public Class TextWork
             '計算書あり↓
             If TblFlag(I) = 0 Then
                 TrpCmd = stMidashi(I).NumStr
-                Dim iCmntNum As Integer
                 WkX1 = stPolyline(I).ptX + (stMidashi(I).BoxPst.ptX + stMBox.NumPst.ptX) / iScale
                 WkY1 = stPolyline(I).ptY + (stMidashi(I).BoxPst.ptY + stMBox.NumPst.ptY) / iScale
                 ibl = UBound(sArrayJ, 1)
@@ -301,7 +247,6 @@ Partial Public Class TextWork
             Else
                 '計算書なし↓
                 TrpCmd = stMidashi(I).NumStr
-                Dim iCmntNum As Integer
                 WkX1 = stPolyline(I).ptX + (stMidashi(I).BoxPst.ptX + stMBox2.NumPst.ptX) / iScale
                 WkY1 = stPolyline(I).ptY + (stMidashi(I).BoxPst.ptY + stMBox2.NumPst.ptY) / iScale
                 ibl = UBound(sArrayJ, 1)

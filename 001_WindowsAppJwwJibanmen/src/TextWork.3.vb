@@ -30,7 +30,6 @@ Partial Public Class TextWork
         Dim dTW As Double
         Dim dTH As Double
         Dim iLayerNum1 As Integer
-        Dim iLayerNum2 As Integer
         Dim dCalW As Double
         Dim dCalH As Double
         Dim iLngR As Integer
@@ -38,43 +37,15 @@ Partial Public Class TextWork
         Dim iLngB As Integer
         Dim iColorCode As Integer
         Dim s1 As String
-        Dim dLngth As Double
-        Dim iSubs As Integer
         Dim iCntr As Integer
-        Dim dTotalLng As Double
-        Dim dSum As Double
-        Dim dCalculate As Double
-        Dim dAverage As Double
-        Dim dAvgGL As Double
-        Dim dGouKei As Double
         Dim sGouKei As String
         Dim dTate As Double
         Dim dYoko As Double
         Dim iShosu As Integer
-        Dim sShosu As String
         Dim iKeta As Integer
         Dim dCircleR As Single
-        Dim sFCD_Panel As String
-        Dim iCriPanel As Integer
-        Dim iECD As Integer
-        Dim iNum1 As Integer
-        Dim iCntsn As Integer
-        Dim dTbLng As Double
-        Dim iEachRng As Integer
-        Dim dMaxRng As Double
         Dim dMaxLng As Double
-        Dim dImiTotalArea As Double
-        Dim dImiTotalLng As Double
-        Dim iAverage As Integer
         Dim iCol As Integer
-        Dim iRowS As Integer
-        Dim iRowE As Integer
-        Dim dImiSum() As Double
-        Dim dImiGL As Double
-        Dim dImiAvGL As Double
-        Dim dImiEcd As Double
-        Dim dImiAverage() As Double
-        Dim dImiCalcs() As Double
         Dim siOffset As Single = 0
 
         iCnt = UBound(Hairetsu.sArrayJ)

@@ -14,8 +14,6 @@ Partial Public Class TextWork
         Dim sLyrNm(9) As String
         Dim iLyrNo(9) As Integer
         Dim Str As String
-        Dim sPath As String
-        Dim CrlNo As Double
         Dim Sx As Double
         Dim Sy As Double
         Dim Ex As Double
@@ -24,47 +22,30 @@ Partial Public Class TextWork
         Dim d_y As Double
         Dim aveX As Double
         Dim aveY As Double
-        Dim sNameStr As String
-        Dim EraseNum As Integer
-        Dim aaa() As Object
-        Dim bbb() As Object
-        Dim poi As Integer
-        Dim k As Integer
 
         Dim stPt As Integer
         Dim sNewLayer As String
         Dim LayerCnt As Integer
-        Dim iMax_sArray As Integer
         Dim i As Integer
         Dim j As Integer
         Dim ouou3 As Double
         Dim ouou4 As Double
-        Dim iTextAttrib As Integer
         Dim kari As Integer
-        Dim BaseX_1 As Double
-        Dim BaseY_1 As Double
-        Dim LastX_1 As Double
-        Dim LastX_1KS As Double
-        Dim LastY_1 As Double
         Dim Kagen As Single
         Dim charNumW As Integer
 
-        Dim MskCenX As Double
-        Dim MskCenY As Double
         Dim ptXX As Double
         Dim ptYY As Double
         Dim uvX As Double
         Dim uvY As Double
 
         Dim TestSun3 As Double
-        Dim HellenNum As Integer
         Dim jjj As Double
         Dim WordStr As String
         Dim SetSpace As Single
         Dim Lvl1Len As Double
         Dim ColorNum As Integer
         Dim Col3 As String
-        Dim li As Integer
         Dim ColR As Integer
         Dim ColG As Integer
         Dim ColB As Integer

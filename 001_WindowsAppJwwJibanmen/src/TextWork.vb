@@ -39,7 +39,6 @@ Partial Public Class TextWork
         Dim midLen(9) As Integer
         Dim iLen As Integer
         Dim iStartX As Integer, iStartY As Integer
-        Dim iLengthX As Integer, iLengthY As Integer
         Dim sLengthX As String, sLengthY As String
 
         'TextReadを呼び出して後にここを起動する

@@ -395,15 +395,10 @@ Public Class Form1
                 If Regex.IsMatch(sArrayX(i), "合計") Then
                     Dim TotalCount As Integer = 0
                     Dim RepNum As Integer = 0
-                    Dim StrngSepVal(), stTblCnsW, stTblCnsH, stTblCnsD As String
-                    Dim StrngSepCnst(), stTblVal1, stTblVal2, stTblVal3 As String
-                    Dim stTblCnt1, stTblCnt3 As String
-                    Dim shukeiY As Double, SumNum As Integer
-                    Dim CngBtmVal, stBtmVal3 As String
-                    Dim ExtrRslt As String
-                    Dim HeikinBtmCheck As Integer, NumPrint As Double
-                    Dim NumNagasa, NumKaku, NumSame As Integer
-                    Dim BtmTtl As Double
+                    Dim StrngSepVal(), stTblCnsW As String
+                    Dim StrngSepCnst(), stTblVal1, stTblVal2 As String
+                    Dim SumNum As Integer
+                    Dim HeikinBtmCheck As Integer
 
                     ' The label's fields stay in sAreaCntnsW for all comparisons below.
                     StrngSepVal = StrngSep(sArrayY(i))
@@ -536,13 +531,10 @@ Public Class Form1
         Dim PageSize(3) As Double
         Dim sLayerNmW(9) As String, sLayerNmH(9) As String
         Dim ckNum(9) As Integer
-        Dim stLineSt As Point_type
-        Dim stLineEn As Point_type
         Dim i As Integer, n As Integer, iEnd As Integer
         Dim sLayerOne As String
         Dim stHorLnStX As Double, stHorLnStY As Double, stHorLnEnX As Double, stHorLnEnY As Double
         Dim stVerLnStX As Double, stVerLnStY As Double, stVerLnEnX As Double, stVerLnEnY As Double
-        Dim StScale As Integer, StDeci As Integer
         Dim strOutPut As String, sAverageMns As String, j As Integer
         Dim stCalNumCntVal As Integer
         Dim BtmTtl As Double
@@ -958,13 +950,10 @@ Public Class Form1
         Dim sLayerNmW(9) As String, sLayerNmH(9) As String
         Dim ckNum(9) As Integer
 
-        Dim stLineSt As Point_type
-        Dim stLineEn As Point_type
         Dim i As Integer, n As Integer
         Dim stHorLnStX As Double, stHorLnStY As Double, stHorLnEnX As Double, stHorLnEnY As Double
         Dim stVerLnStX As Double, stVerLnStY As Double, stVerLnEnX As Double, stVerLnEnY As Double
-        Dim StScale As Integer, StDeci As Integer
-        Dim strOutPut As String, sAverageMns As String, strAddText As String, j As Integer
+        Dim strOutPut As String, sAverageMns As String, strAddText As String
         Dim stCalNumCntVal As Integer
         Dim BtmTtl As Double
         Dim sAvrInt As String
