@@ -1,7 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports ClassLibraryThings.WindowsAppJwwJibanmen
-Imports ClassLibraryThings.Jibanmen
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

@@ -1,8 +1,3 @@
-Imports MathClassLibrary.Math2D
-Imports MathClassLibrary.CartesianF
-Imports JWW.JWWLib
-Imports JWW.MathLib
-Imports JWW.Header
 Imports System.Math
 Imports Microsoft.VisualBasic.FileIO
 

@@ -1,7 +1,5 @@
-Imports Jwwfile
 Imports System.Runtime.InteropServices
 Imports System.IO
-Imports Accessjiban
 Imports System.Data.OleDb
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
