@@ -39,8 +39,8 @@ Partial Public Class Form1
 
         ' These seeds assume every height lies between -1000 and 1000; a height outside that range
         ' would not replace them.
-        Dim sngMax As Single = 1000.0
-        Dim sngMin As Single = -1000.0
+        Dim sngMin As Single = 1000.0
+        Dim sngMax As Single = -1000.0
 
         For i = 0 To iUbound
             dStPntX = stLine(i).StPoint.ptX
@@ -100,20 +100,19 @@ Partial Public Class Form1
                 stTrape(iUbound).SqrSum = (stTrape(iUbound).StHgt + stTrape(iUbound).EnHgt) / 2 * stTrape(iUbound).Lngth
             End If
 
-            ' sngMax starts high and keeps the smaller value, so after the loop it holds the
-            ' lowest corner height, and sngMin holds the highest. sngMin - sngMax is therefore the
-            ' lot's height range.
-            If sngMax > Hght1(i) Then
-                sngMax = Hght1(i)
-            End If
-            If sngMax > Hght2(i) Then
-                sngMax = Hght2(i)
-            End If
-            If sngMin < Hght1(i) Then
+            ' After the loop sngMin holds the lowest corner height and sngMax the highest, so
+            ' sngMax - sngMin is the lot's height range.
+            If sngMin > Hght1(i) Then
                 sngMin = Hght1(i)
             End If
-            If sngMin < Hght2(i) Then
+            If sngMin > Hght2(i) Then
                 sngMin = Hght2(i)
+            End If
+            If sngMax < Hght1(i) Then
+                sngMax = Hght1(i)
+            End If
+            If sngMax < Hght2(i) Then
+                sngMax = Hght2(i)
             End If
 
             ' The file keeps the raw heights, not the rounded and scaled ones, in side order Hght1
@@ -125,9 +124,9 @@ Partial Public Class Form1
         File.WriteAllLines(sFilePathD2, sArrayD2, Encoding.Default)
 
         ' A range of exactly 3 or less is built as one region without asking.
-        If sngMin - sngMax > 3 Then
+        If sngMax - sngMin > 3 Then
             frmDialog10.ShowDialog()
-            Dim iLblSetTmp As Integer
+            Dim iFrstNum As Integer
             ' Cancelflg 0 means the dialog was confirmed. Cancelling either dialog purges and
             ' closes the form.
             If frmDialog10.Cancelflg = 0 Then
@@ -136,22 +135,22 @@ Partial Public Class Form1
                     frmDialog11.ShowDialog()
                     If frmDialog11.Cancelflg = 0 Then
                         If frmDialog11.RadioButton1.Checked = True Then
-                            iLblSet = 1
+                            iLblSet = LEBEL_SET.MIMLBL
                         ElseIf frmDialog11.RadioButton2.Checked = True Then
-                            iLblSet = 2
+                            iLblSet = LEBEL_SET.MAXLBL
                         ElseIf frmDialog11.RadioButton3.Checked = True Then
-                            iLblSet = 3
+                            iLblSet = LEBEL_SET.ANYLBL
                             dAnyLbl = Val(frmDialog11.TextBox1.Text)
                         Else
                             ' With no option checked, setting 1 is used.
-                            iLblSet = 1
+                            iLblSet = LEBEL_SET.MIMLBL
                         End If
-                        If iLblSet = 1 Then
+                        If iLblSet = LEBEL_SET.MIMLBL Then
                             ' Setting 1 bases the cuts on the lowest height. A range over 3 up to
                             ' 6 gives one cut and two regions; over 6 up to 9 gives two cuts and
                             ' three regions, the second 3 above the lowest.
-                            If sngMin - sngMax > 3 And sngMin - sngMax <= 6 Then
-                                SepFrmMnmlbl(stLine, stTrape, sngMax, iLblSetTmp)
+                            If sngMax - sngMin > 3 And sngMax - sngMin <= 6 Then
+                                SepFrmMnmlbl(stLine, stTrape, sngMin, iFrstNum)
                                 iFrstNumbr = 0
                                 If ChckSep(stTrape1_1, 0) And ChckSep(stTrape1_2, 0) Then
                                     stLine1 = stLIneSp1_1
@@ -166,8 +165,8 @@ Partial Public Class Form1
                                     Call Purge()
                                     Me.Close()
                                 End If
-                            ElseIf sngMin - sngMax > 6 And sngMin - sngMax <= 9 Then
-                                SepFrmMnmlbl(stLine, stTrape, sngMax, iLblSetTmp)
+                            ElseIf sngMax - sngMin > 6 And sngMax - sngMin <= 9 Then
+                                SepFrmMnmlbl(stLine, stTrape, sngMin, iFrstNum)
                                 ' Only the lower piece is checked with ChckSep here; the remainder
                                 ' is checked by ChckSep2 before it is split again.
                                 If ChckSep(stTrape1_1, 0) Then
@@ -202,12 +201,12 @@ Partial Public Class Form1
                                         ' Results are read back from the same stLIneSp1_* and
                                         ' stTrape1_* fields as the first split, so the first
                                         ' region is taken out above before this call.
-                                        SepFrmMnmlbl(stLineTmp, stTrapeTmp, sngMax + 3, iLblSetTmp)
+                                        SepFrmMnmlbl(stLineTmp, stTrapeTmp, sngMin + 3, iFrstNum)
                                         ' iFrstNumbr 0 marks a two-region split and 1 a
                                         ' three-region split, with iScndNumbr taken from the
                                         ' second split.
                                         iFrstNumbr = 1
-                                        iScndNumbr = iLblSetTmp
+                                        iScndNumbr = iFrstNum
                                         If ChckSep(stTrape1_1, 0) And ChckSep(stTrape1_2, 0) Then
                                             stLine2 = stLIneSp1_1
                                             stLine3 = stLIneSp1_2
@@ -237,11 +236,11 @@ Partial Public Class Form1
                                 ' and nothing is purged.
                                 MessageBox.Show("高低差が９ｍを超えるため本ソフトでは算出できません。", "利用規定")
                             End If
-                        ElseIf iLblSet = 2 Then
-                            If sngMin - sngMax > 3 And sngMin - sngMax <= 6 Then
+                        ElseIf iLblSet = LEBEL_SET.MAXLBL Then
+                            If sngMax - sngMin > 3 And sngMax - sngMin <= 6 Then
                                 ' Setting 2 mirrors setting 1 from the highest height, with the
                                 ' second cut 3 below it.
-                                SepFrmMaxlbl(stLine, stTrape, sngMin, iLblSetTmp)
+                                SepFrmMaxlbl(stLine, stTrape, sngMax, iFrstNum)
                                 iFrstNumbr = 0
                                 If ChckSep(stTrape1_1, 0) And ChckSep(stTrape1_2, 0) Then
                                     stLine1 = stLIneSp1_1
@@ -256,8 +255,8 @@ Partial Public Class Form1
                                     Call Purge()
                                     Me.Close()
                                 End If
-                            ElseIf sngMin - sngMax > 6 And sngMin - sngMax <= 9 Then
-                                SepFrmMaxlbl(stLine, stTrape, sngMin, iLblSetTmp)
+                            ElseIf sngMax - sngMin > 6 And sngMax - sngMin <= 9 Then
+                                SepFrmMaxlbl(stLine, stTrape, sngMax, iFrstNum)
                                 If ChckSep(stTrape1_1, 0) Then
                                     stLine1 = stLIneSp1_1
                                     stLineTmp = stLIneSp1_2
@@ -284,9 +283,9 @@ Partial Public Class Form1
                                                 stTrapeTmp(i).AftHgt = stTrapeTmp(0).EnHgt
                                             End If
                                         Next i
-                                        SepFrmMaxlbl(stLineTmp, stTrapeTmp, sngMin - 3, iLblSetTmp)
+                                        SepFrmMaxlbl(stLineTmp, stTrapeTmp, sngMax - 3, iFrstNum)
                                         iFrstNumbr = 1
-                                        iScndNumbr = iLblSetTmp
+                                        iScndNumbr = iFrstNum
                                         If ChckSep(stTrape1_1, 0) And ChckSep(stTrape1_2, 0) Then
                                             stLine2 = stLIneSp1_1
                                             stLine3 = stLIneSp1_2
@@ -314,19 +313,19 @@ Partial Public Class Form1
                             Else
                                 MessageBox.Show("高低差が９ｍを超えるため本ソフトでは算出できません。", "利用規定")
                             End If
-                        ElseIf iLblSet = 3 Then
+                        ElseIf iLblSet = LEBEL_SET.ANYLBL Then
                             ' The typed level must lie between the lowest and highest heights. Val
                             ' turns non-numeric text into 0, which fails here unless the lowest
                             ' point is at or below 0.
-                            If dAnyLbl < sngMax Or sngMin < dAnyLbl Then
+                            If dAnyLbl < sngMin Or sngMax < dAnyLbl Then
                                 MessageBox.Show("基点は最低点から最高点の間で設定する必要があります。", "注意")
                                 Call Purge()
                                 Me.Close()
-                            ElseIf dAnyLbl - sngMax <= 3 And sngMin - dAnyLbl <= 3 Then
+                            ElseIf dAnyLbl - sngMin <= 3 And sngMax - dAnyLbl <= 3 Then
                                 ' The cut level reaches SepFrmAnylbl through dAnyLbl, which is
                                 ' adjusted before each call, while the argument here stays the
                                 ' lowest height.
-                                SepFrmAnylbl(stLine, stTrape, sngMax, iLblSetTmp)
+                                SepFrmAnylbl(stLine, stTrape, sngMin, iFrstNum)
                                 iFrstNumbr = 0
                                 If ChckSep(stTrape1_1, 1) And ChckSep(stTrape1_2, 2) Then
                                     stLine1 = stLIneSp1_1
@@ -341,9 +340,9 @@ Partial Public Class Form1
                                     Call Purge()
                                     Me.Close()
                                 End If
-                            ElseIf dAnyLbl - sngMax < 6 And sngMin - dAnyLbl = 0 Then
+                            ElseIf dAnyLbl - sngMin < 6 And sngMax - dAnyLbl = 0 Then
                                 dAnyLbl = dAnyLbl - 3
-                                SepFrmAnylbl(stLine, stTrape, sngMax, iLblSetTmp)
+                                SepFrmAnylbl(stLine, stTrape, sngMin, iFrstNum)
                                 iFrstNumbr = 0
                                 If ChckSep(stTrape1_1, 1) And ChckSep(stTrape1_2, 2) Then
                                     stLine1 = stLIneSp1_1
@@ -358,14 +357,14 @@ Partial Public Class Form1
                                     Call Purge()
                                     Me.Close()
                                 End If
-                            ElseIf (dAnyLbl - sngMax <= 3 And sngMin - dAnyLbl <= 6) Or (dAnyLbl - sngMax <= 6 And sngMin - dAnyLbl <= 3) Then
-                                If dAnyLbl - sngMax <= 3 And sngMin - dAnyLbl <= 6 Then
+                            ElseIf (dAnyLbl - sngMin <= 3 And sngMax - dAnyLbl <= 6) Or (dAnyLbl - sngMin <= 6 And sngMax - dAnyLbl <= 3) Then
+                                If dAnyLbl - sngMin <= 3 And sngMax - dAnyLbl <= 6 Then
                                 Else
-                                    If dAnyLbl - sngMax <= 6 And sngMin - dAnyLbl <= 3 Then
+                                    If dAnyLbl - sngMin <= 6 And sngMax - dAnyLbl <= 3 Then
                                         dAnyLbl = dAnyLbl - 3
                                     End If
                                 End If
-                                SepFrmAnylbl(stLine, stTrape, sngMax, iLblSetTmp)
+                                SepFrmAnylbl(stLine, stTrape, sngMin, iFrstNum)
                                 If ChckSep(stTrape1_1, 1) Then
                                     stLine1 = stLIneSp1_1
                                     stLineTmp = stLIneSp1_2
@@ -396,9 +395,9 @@ Partial Public Class Form1
                                         ' the lowering above, and the argument then equals the
                                         ' first cut's level.
                                         dAnyLbl = dAnyLbl + 3
-                                        SepFrmAnylbl(stLineTmp, stTrapeTmp, dAnyLbl - 3, iLblSetTmp)
+                                        SepFrmAnylbl(stLineTmp, stTrapeTmp, dAnyLbl - 3, iFrstNum)
                                         iFrstNumbr = 1
-                                        iScndNumbr = iLblSetTmp
+                                        iScndNumbr = iFrstNum
                                         If ChckSep(stTrape1_1, 1) And ChckSep(stTrape1_2, 2) Then
                                             stLine2 = stLIneSp1_1
                                             stLine3 = stLIneSp1_2

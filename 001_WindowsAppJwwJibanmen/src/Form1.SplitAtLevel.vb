@@ -407,9 +407,9 @@ Partial Public Class Form1
             End If
         Next
         'セパレート地盤面を含んでいる断面の処理
-        If iLblSet = 3 And flg = 1 And dAnyLbl < dHeighMX Then
+        If iLblSet = LEBEL_SET.ANYLBL And flg = 1 And dAnyLbl < dHeighMX Then
             ChckSep = False
-        ElseIf iLblSet = 3 And flg = 2 And dAnyLbl > dHeighMi Then
+        ElseIf iLblSet = LEBEL_SET.ANYLBL And flg = 2 And dAnyLbl > dHeighMi Then
             ChckSep = False
         ElseIf dHeighMX - dHeighMi > 3 Then
             ChckSep = False
