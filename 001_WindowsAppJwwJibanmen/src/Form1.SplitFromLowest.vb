@@ -3,50 +3,50 @@ Partial Public Class Form1
 
     Private Sub SepFrmMnmlbl(stLine() As Hairetsu.Line, stTrape() As Hairetsu.Trape, sMinHgt As Single, ByRef iFrstNum As Integer)
 
-        Dim i, LineNumber, TrapeNummer As Integer
+        Dim i, LineNumber, TrapeNumber As Integer
 
         LineNumber = UBound(stLine)
         ' The lines are stored twice in one array so a walk starting at any line can run once
         ' round the closed boundary without wrapping the index. For 4 lines (UBound 3) this gives
         ' 8 entries with bound 7.
-        TrapeNummer = (LineNumber + 1) * 2 - 1
+        TrapeNumber = (LineNumber + 1) * 2 - 1
 
-        Dim sttLIneSp(TrapeNummer) As Hairetsu.Line
-        Dim stttrape(TrapeNummer) As Hairetsu.Trape
+        Dim stLineSp(TrapeNumber) As Hairetsu.Line
+        Dim stTrapeSp(TrapeNumber) As Hairetsu.Trape
         ' ReDim without Preserve clears whatever these shared arrays held before.
-        ReDim Hairetsu.stTrape1_1(TrapeNummer)
-        ReDim Hairetsu.stTrape1_2(TrapeNummer)
+        ReDim Hairetsu.stTrape1_1(TrapeNumber)
+        ReDim Hairetsu.stTrape1_2(TrapeNumber)
 
         For i = 0 To LineNumber
 
-            sttLIneSp(i).StPoint.ptX = stLine(i).StPoint.ptX
-            sttLIneSp(i).StPoint.ptY = stLine(i).StPoint.ptY
-            sttLIneSp(i).EnPoint.ptX = stLine(i).EnPoint.ptX
-            sttLIneSp(i).EnPoint.ptY = stLine(i).EnPoint.ptY
-            stttrape(i).StHgt = stTrape(i).StHgt
-            stttrape(i).EnHgt = stTrape(i).EnHgt
-            stttrape(i).SameStHgt = stTrape(i).SameStHgt
-            stttrape(i).SameEnHgt = stTrape(i).SameEnHgt
-            stttrape(i).PreHgt = stTrape(i).PreHgt
-            stttrape(i).AftHgt = stTrape(i).AftHgt
-            stttrape(i).Lngth = stTrape(i).Lngth
+            stLineSp(i).StPoint.ptX = stLine(i).StPoint.ptX
+            stLineSp(i).StPoint.ptY = stLine(i).StPoint.ptY
+            stLineSp(i).EnPoint.ptX = stLine(i).EnPoint.ptX
+            stLineSp(i).EnPoint.ptY = stLine(i).EnPoint.ptY
+            stTrapeSp(i).StHgt = stTrape(i).StHgt
+            stTrapeSp(i).EnHgt = stTrape(i).EnHgt
+            stTrapeSp(i).SameStHgt = stTrape(i).SameStHgt
+            stTrapeSp(i).SameEnHgt = stTrape(i).SameEnHgt
+            stTrapeSp(i).PreHgt = stTrape(i).PreHgt
+            stTrapeSp(i).AftHgt = stTrape(i).AftHgt
+            stTrapeSp(i).Lngth = stTrape(i).Lngth
 
 
         Next
 
         For i = 0 To LineNumber
 
-            sttLIneSp(LineNumber + i + 1).StPoint.ptX = stLine(i).StPoint.ptX
-            sttLIneSp(LineNumber + i + 1).StPoint.ptY = stLine(i).StPoint.ptY
-            sttLIneSp(LineNumber + i + 1).EnPoint.ptX = stLine(i).EnPoint.ptX
-            sttLIneSp(LineNumber + i + 1).EnPoint.ptY = stLine(i).EnPoint.ptY
-            stttrape(LineNumber + i + 1).StHgt = stTrape(i).StHgt
-            stttrape(LineNumber + i + 1).EnHgt = stTrape(i).EnHgt
-            stttrape(LineNumber + i + 1).SameStHgt = stTrape(i).SameStHgt
-            stttrape(LineNumber + i + 1).SameEnHgt = stTrape(i).SameEnHgt
-            stttrape(LineNumber + i + 1).PreHgt = stTrape(i).PreHgt
-            stttrape(LineNumber + i + 1).AftHgt = stTrape(i).AftHgt
-            stttrape(LineNumber + i + 1).Lngth = stTrape(i).Lngth
+            stLineSp(LineNumber + i + 1).StPoint.ptX = stLine(i).StPoint.ptX
+            stLineSp(LineNumber + i + 1).StPoint.ptY = stLine(i).StPoint.ptY
+            stLineSp(LineNumber + i + 1).EnPoint.ptX = stLine(i).EnPoint.ptX
+            stLineSp(LineNumber + i + 1).EnPoint.ptY = stLine(i).EnPoint.ptY
+            stTrapeSp(LineNumber + i + 1).StHgt = stTrape(i).StHgt
+            stTrapeSp(LineNumber + i + 1).EnHgt = stTrape(i).EnHgt
+            stTrapeSp(LineNumber + i + 1).SameStHgt = stTrape(i).SameStHgt
+            stTrapeSp(LineNumber + i + 1).SameEnHgt = stTrape(i).SameEnHgt
+            stTrapeSp(LineNumber + i + 1).PreHgt = stTrape(i).PreHgt
+            stTrapeSp(LineNumber + i + 1).AftHgt = stTrape(i).AftHgt
+            stTrapeSp(LineNumber + i + 1).Lngth = stTrape(i).Lngth
 
         Next
 
@@ -61,13 +61,13 @@ Partial Public Class Form1
         ' millimetre so that a point on the 3 m level compares equal to 3. The first match is where
         ' the boundary reaches the 3 m level. SptMnr 3 puts the split at the line's end point, and
         ' SptMnr 2 puts it inside the line.
-        For i = 0 To TrapeNummer
+        For i = 0 To TrapeNumber
 
-            StHgt = Math.Round(stttrape(i).StHgt / 1000 - sMinHgt, 3)
-            EnHgt = Math.Round(stttrape(i).EnHgt / 1000 - sMinHgt, 3)
-            SameEnHgt = Math.Round(stttrape(i).SameEnHgt / 1000 - sMinHgt, 3)
-            PreHgt = stttrape(i).PreHgt / 1000
-            AftHgt = Math.Round(stttrape(i).AftHgt / 1000 - sMinHgt, 3)
+            StHgt = Math.Round(stTrapeSp(i).StHgt / 1000 - sMinHgt, 3)
+            EnHgt = Math.Round(stTrapeSp(i).EnHgt / 1000 - sMinHgt, 3)
+            SameEnHgt = Math.Round(stTrapeSp(i).SameEnHgt / 1000 - sMinHgt, 3)
+            PreHgt = stTrapeSp(i).PreHgt / 1000
+            AftHgt = Math.Round(stTrapeSp(i).AftHgt / 1000 - sMinHgt, 3)
 
             If EnHgt < 3 And SameEnHgt = 3 Then
                 FstNum = i
@@ -94,12 +94,12 @@ Partial Public Class Form1
 
         ' Searching from FstNum + 1 finds where the boundary drops back below 3 m. SptRnn 1 splits
         ' at the line's start point, and SptRnn 2 splits inside the line.
-        For i = FstNum + 1 To TrapeNummer
+        For i = FstNum + 1 To TrapeNumber
 
-            StHgt = Math.Round(stttrape(i).StHgt / 1000 - sMinHgt, 3)
-            EnHgt = Math.Round(stttrape(i).EnHgt / 1000 - sMinHgt, 3)
-            SameStHgt = Math.Round(stttrape(i).SameStHgt / 1000 - sMinHgt, 3)
-            PreHgt = stttrape(i).PreHgt / 1000
+            StHgt = Math.Round(stTrapeSp(i).StHgt / 1000 - sMinHgt, 3)
+            EnHgt = Math.Round(stTrapeSp(i).EnHgt / 1000 - sMinHgt, 3)
+            SameStHgt = Math.Round(stTrapeSp(i).SameStHgt / 1000 - sMinHgt, 3)
+            PreHgt = stTrapeSp(i).PreHgt / 1000
 
             If SameStHgt >= 3 And StHgt < 3 Then
                 ScndNum = i
@@ -132,18 +132,18 @@ Partial Public Class Form1
             ' The walk covers one more line than the boundary has, so it ends on the copy of the
             ' FstNum line. That repeated entry lands last in group 1 and is cut off by the ReDim
             ' Preserve below. FstNum is at most LineNumber, so the last index stays within
-            ' TrapeNummer.
+            ' TrapeNumber.
             For i = FstNum To FstNum + LineNumber + 1
 
-                PtX1_1 = sttLIneSp(i).StPoint.ptX
-                PtY1_1 = sttLIneSp(i).StPoint.ptY
-                PtX2_1 = sttLIneSp(i).EnPoint.ptX
-                PtY2_1 = sttLIneSp(i).EnPoint.ptY
+                PtX1_1 = stLineSp(i).StPoint.ptX
+                PtY1_1 = stLineSp(i).StPoint.ptY
+                PtX2_1 = stLineSp(i).EnPoint.ptX
+                PtY2_1 = stLineSp(i).EnPoint.ptY
                 ' From here StHgt and EnHgt hold raw heights in millimetres, not metres above the
                 ' minimum, so the split level is written as 3000 + sMinHgt * 1000.
-                StHgt = stttrape(i).StHgt
-                EnHgt = stttrape(i).EnHgt
-                OrgLength = stttrape(i).Lngth
+                StHgt = stTrapeSp(i).StHgt
+                EnHgt = stTrapeSp(i).EnHgt
+                OrgLength = stTrapeSp(i).Lngth
 
 
                 ' Line 0 is placed at i = 0 when the walk starts on it, else at its second copy.
@@ -231,8 +231,8 @@ Partial Public Class Form1
                         ' end lies above it. A start at 1 m and an end at 5 m give 2 and 2, so the
                         ' split falls at the midpoint. The lower part goes to group 1 and the
                         ' upper part to group 2.
-                        hgt1_1 = 3 - (stttrape(i).StHgt / 1000 - sMinHgt)
-                        hgt2_1 = stttrape(i).EnHgt / 1000 - sMinHgt - 3
+                        hgt1_1 = 3 - (stTrapeSp(i).StHgt / 1000 - sMinHgt)
+                        hgt2_1 = stTrapeSp(i).EnHgt / 1000 - sMinHgt - 3
 
                         PtX1_2 = PtX1_1 + (PtX2_1 - PtX1_1) * hgt1_1 / (hgt1_1 + hgt2_1)
                         PtY1_2 = PtY1_1 + (PtY2_1 - PtY1_1) * hgt1_1 / (hgt1_1 + hgt2_1)
@@ -345,8 +345,8 @@ Partial Public Class Form1
                         ' These heights are measured from the end. A start at 5 m and an end at 2
                         ' m give 2 and 1, so the split lies a third of the way from the end toward
                         ' the start. The upper part goes to group 2 and the lower part to group 1.
-                        HgtL2_1 = stttrape(i).StHgt / 1000 - sMinHgt - 3
-                        Hgtw3_1 = 3 - (stttrape(i).EnHgt / 1000 - sMinHgt)
+                        HgtL2_1 = stTrapeSp(i).StHgt / 1000 - sMinHgt - 3
+                        Hgtw3_1 = 3 - (stTrapeSp(i).EnHgt / 1000 - sMinHgt)
 
 
                         Pt1PtX = PtX2_1 + (PtX1_1 - PtX2_1) * Hgtw3_1 / (HgtL2_1 + Hgtw3_1)
