@@ -20,7 +20,7 @@ Partial Public Class Form1
             ' Every side index from 0 to UBound(stLine) must be in OldList.
             If OldList.Contains(i) = False Then
                 iFlag = 1
-                sMsg = sMsg & Format(i + 1, "00").ToString & ","
+                sMsg = sMsg & Format(i + 1, "00") & ","
             End If
         Next i
 

@@ -42,12 +42,12 @@ Partial Public Class Form1
             If Hght1(i) <> Hght2(i) Then
                 Num = Format(i + 1, "00")
 
-                NumList(i) = Num & " : ① " & Format(Hght1(i), "0.000").ToString & "  ② " & Format(Hght2(i), "0.000").ToString
+                NumList(i) = Num & " : ① " & Format(Hght1(i), "0.000") & "  ② " & Format(Hght2(i), "0.000")
                 OldList.Add(i)
             Else
                 Num = Format(i + 1, "00")
 
-                NumList(i) = Num & " : ① " & Format(Hght1(i), "0.000").ToString
+                NumList(i) = Num & " : ① " & Format(Hght1(i), "0.000")
                 OldList.Add(i)
             End If
         Next

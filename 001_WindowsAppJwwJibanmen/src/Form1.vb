@@ -305,7 +305,7 @@ ErrLoop:
             Hght2(i) = Val(TextBox2.Text)
 
             '選択行挿入
-            NumList(i) = No & " : ① " & Format(Hght1(i), "0.000").ToString & "  ② " & Format(Hght2(i), "0.000").ToString
+            NumList(i) = No & " : ① " & Format(Hght1(i), "0.000") & "  ② " & Format(Hght2(i), "0.000")
 
             ' TextBox1 is kept so its value carries over to the next segment.
             TextBox2.Text = ""
@@ -323,7 +323,7 @@ ErrLoop:
             Hght2(i) = Val(TextBox1.Text)
 
             '選択行挿入
-            NumList(i) = No & " : ① " & Format(Hght1(i), "0.000").ToString
+            NumList(i) = No & " : ① " & Format(Hght1(i), "0.000")
             OldList.Add(i)
         End If
 

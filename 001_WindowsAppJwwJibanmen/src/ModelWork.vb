@@ -82,12 +82,12 @@ Module ModelWork
         End Select
         ' The number is zero-padded to two digits: i = 0 gives "01". From index 99 onward it grows
         ' to three digits.
-        stMidashi(i).NumStr = Format(i + 1, "00").ToString '支番
-        stMidashi(i).Lvl1Str = Format(Hght1(i), "0.000").ToString  '標高
+        stMidashi(i).NumStr = Format(i + 1, "00") '支番
+        stMidashi(i).Lvl1Str = Format(Hght1(i), "0.000")  '標高
         ' This is an exact Double comparison. TblFlag(i) is 0 when a second elevation is shown and
         ' 1 when the placeholder is used, so Hght1, Hght2 and TblFlag must all have index i.
         If Hght1(i) <> Hght2(i) Then '上下の標高が異なる場合下を追加
-            stMidashi(i).Lvl2Str = Format(Hght2(i), "0.000").ToString
+            stMidashi(i).Lvl2Str = Format(Hght2(i), "0.000")
             TblFlag(i) = 0
         Else
             stMidashi(i).Lvl2Str = "　―"
@@ -150,15 +150,15 @@ Module ModelWork
                 stMidashi1(i).Hikid(1).EnPoint.ptX = 10 * LtrH * -1 * tms
                 stMidashi1(i).Hikid(1).EnPoint.ptY = 12 * LtrW * tms
         End Select
-        stMidashi1(i).NumStr = Format(i + 1, "00").ToString '支番
+        stMidashi1(i).NumStr = Format(i + 1, "00") '支番
         ' Point i lies between segment i - 1 and segment i. For i = 0 it wraps to the last
         ' segment, treating the boundary as a closed loop. stTrape1 must not be empty.
         If i = 0 Then
             ' Heights are divided by 1000 before display, so 12345 prints as "12.345". The
             ' equality test below uses the undivided values.
-            stMidashi1(i).Lvl1Str = Format(stTrape1(UBound(stTrape1)).EnHgt / 1000, "0.000").ToString '標高
+            stMidashi1(i).Lvl1Str = Format(stTrape1(UBound(stTrape1)).EnHgt / 1000, "0.000") '標高
             If stTrape1(UBound(stTrape1)).EnHgt <> stTrape1(0).StHgt Then '上下の標高が異なる場合下を追加
-                stMidashi1(i).Lvl2Str = Format(stTrape1(0).StHgt / 1000, "0.000").ToString
+                stMidashi1(i).Lvl2Str = Format(stTrape1(0).StHgt / 1000, "0.000")
                 TblFlag1(i) = 0
             Else
                 stMidashi1(i).Lvl2Str = "　―"
@@ -167,9 +167,9 @@ Module ModelWork
         ElseIf i <> 0 Then
             ' The upper label is the end height of the preceding segment, and the lower label is
             ' the start height of this segment.
-            stMidashi1(i).Lvl1Str = Format(stTrape1(i - 1).EnHgt / 1000, "0.000").ToString '標高
+            stMidashi1(i).Lvl1Str = Format(stTrape1(i - 1).EnHgt / 1000, "0.000") '標高
             If stTrape1(i - 1).EnHgt <> stTrape1(i).StHgt Then '上下の標高が異なる場合下を追加
-                stMidashi1(i).Lvl2Str = Format(stTrape1(i).StHgt / 1000, "0.000").ToString
+                stMidashi1(i).Lvl2Str = Format(stTrape1(i).StHgt / 1000, "0.000")
                 TblFlag1(i) = 0
             Else
                 stMidashi1(i).Lvl2Str = "　―"
@@ -238,20 +238,20 @@ Module ModelWork
                 stMidashi2(i).Hikid(1).EnPoint.ptX = 10 * LtrH * -1
                 stMidashi2(i).Hikid(1).EnPoint.ptY = 12 * LtrW * tms
         End Select
-        stMidashi2(i).NumStr = Format(i + 1, "00").ToString '支番
+        stMidashi2(i).NumStr = Format(i + 1, "00") '支番
         If i = 0 Then
-            stMidashi2(i).Lvl1Str = Format(stTrape2(UBound(stTrape2)).EnHgt / 1000, "0.000").ToString '標高
+            stMidashi2(i).Lvl1Str = Format(stTrape2(UBound(stTrape2)).EnHgt / 1000, "0.000") '標高
             If stTrape2(UBound(stTrape2)).EnHgt <> stTrape2(0).StHgt Then '上下の標高が異なる場合下を追加
-                stMidashi2(i).Lvl2Str = Format(stTrape2(0).StHgt / 1000, "0.000").ToString
+                stMidashi2(i).Lvl2Str = Format(stTrape2(0).StHgt / 1000, "0.000")
                 TblFlag2(i) = 0
             Else
                 stMidashi2(i).Lvl2Str = "　―"
                 TblFlag2(i) = 1
             End If
         ElseIf i <> 0 Then
-            stMidashi2(i).Lvl1Str = Format(stTrape2(i - 1).EnHgt / 1000, "0.000").ToString '標高
+            stMidashi2(i).Lvl1Str = Format(stTrape2(i - 1).EnHgt / 1000, "0.000") '標高
             If stTrape2(i - 1).EnHgt <> stTrape2(i).StHgt Then '上下の標高が異なる場合下を追加
-                stMidashi2(i).Lvl2Str = Format(stTrape2(i).StHgt / 1000, "0.000").ToString
+                stMidashi2(i).Lvl2Str = Format(stTrape2(i).StHgt / 1000, "0.000")
                 TblFlag2(i) = 0
             Else
                 stMidashi2(i).Lvl2Str = "　―"
@@ -311,20 +311,20 @@ Module ModelWork
                 stMidashi3(i).Hikid(1).EnPoint.ptX = 10 * LtrH * -1 * tms
                 stMidashi3(i).Hikid(1).EnPoint.ptY = 12 * LtrW * tms
         End Select
-        stMidashi3(i).NumStr = Format(i + 1, "00").ToString '支番
+        stMidashi3(i).NumStr = Format(i + 1, "00") '支番
         If i = 0 Then
-            stMidashi3(i).Lvl1Str = Format(stTrape3(UBound(stTrape3)).EnHgt / 1000, "0.000").ToString '標高
+            stMidashi3(i).Lvl1Str = Format(stTrape3(UBound(stTrape3)).EnHgt / 1000, "0.000") '標高
             If stTrape3(UBound(stTrape3)).EnHgt <> stTrape3(0).StHgt Then '上下の標高が異なる場合下を追加
-                stMidashi3(i).Lvl2Str = Format(stTrape3(0).StHgt / 1000, "0.000").ToString
+                stMidashi3(i).Lvl2Str = Format(stTrape3(0).StHgt / 1000, "0.000")
                 TblFlag3(i) = 0
             Else
                 stMidashi3(i).Lvl2Str = "　―"
                 TblFlag3(i) = 1
             End If
         ElseIf i <> 0 Then
-            stMidashi3(i).Lvl1Str = Format(stTrape3(i - 1).EnHgt / 1000, "0.000").ToString '標高
+            stMidashi3(i).Lvl1Str = Format(stTrape3(i - 1).EnHgt / 1000, "0.000") '標高
             If stTrape3(i - 1).EnHgt <> stTrape3(i).StHgt Then '上下の標高が異なる場合下を追加
-                stMidashi3(i).Lvl2Str = Format(stTrape3(i).StHgt / 1000, "0.000").ToString
+                stMidashi3(i).Lvl2Str = Format(stTrape3(i).StHgt / 1000, "0.000")
                 TblFlag3(i) = 0
             Else
                 stMidashi3(i).Lvl2Str = "　―"
