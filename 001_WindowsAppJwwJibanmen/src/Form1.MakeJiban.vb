@@ -142,10 +142,6 @@ Partial Public Class Form1
                 ' by its direction from this point.
                 ptFocus.ptY = FocusPntMake(stPolyline).ptY
 
-                '縦横番号の位置=====================================
-                Dim iOffsetH As Double
-                iOffsetH = 20 * siTxtTypeH / 3
-                '======================================================
                 For j = 0 To UBnd
                     '線方向のベクトルを求める
                     LineDirect = MyCal.VecDirection(ptFocus.ptX, ptFocus.ptY, stPolyline(j).ptX, stPolyline(j).ptY)
@@ -353,10 +349,6 @@ Partial Public Class Form1
                 ptFocus.ptY = FocusPntMake(stPolyline).ptY
                 '-------------------------------------------
 
-                '縦横番号の位置=====================================
-                Dim iOffsetH As Double
-                iOffsetH = 20 * siTxtTypeH / 3
-                '======================================================
 
                 '-----------------------------------------------
                 For j = 0 To UBnd

@@ -17,7 +17,6 @@ Partial Public Class Form1
 
         Dim BasePos As String
         Dim DirectionRad As Single
-        Dim TextHeight As Double
         Dim i As Integer
         Dim VertCnt1 As Integer    'ポリライン上の座標数（左側）-1
         Dim VertCnt2 As Integer    'ポリライン上の座標数（右側）-1
@@ -101,8 +100,7 @@ Partial Public Class Form1
                 HghtScale = CInt(frmDialog3.TextBox5.Text)
                 iColor = CInt(frmDialog3.TextBox6.Text)
 
-                ' This runs after the text type is settled. This branch does not assign siTxtTypeH
-                ' itself before it is read for TextHeight below.
+                ' This runs after the text type is settled, and sets siTxtTypeW, H and D from it.
                 Call MyTextWork.TextOprtn()
 
                 ' The settings file has eight lines: group, layer, line number, text type, export
@@ -141,7 +139,6 @@ Partial Public Class Form1
                 datTextStart.ptY = FocusPntMake(stPolyline1).ptY
 
                 ' For example, siTxtTypeH 650 gives 4333.33.
-                TextHeight = 20 * siTxtTypeH / 3
 
                 ' ReDim without Preserve discards earlier labels and flags. MidashiMake1 then
                 ' fills them per index i.
@@ -175,7 +172,6 @@ Partial Public Class Form1
                 datTextStart.ptX = FocusPntMake(stPolyline2).ptX
                 datTextStart.ptY = FocusPntMake(stPolyline2).ptY
 
-                TextHeight = 20 * siTxtTypeH / 3
 
                 ReDim stMidashi2(VertCnt2)
                 ReDim TblFlag2(VertCnt2)
@@ -213,7 +209,6 @@ Partial Public Class Form1
                     datTextStart.ptX = FocusPntMake(stPolyline3).ptX
                     datTextStart.ptY = FocusPntMake(stPolyline3).ptY
 
-                    TextHeight = 20 * siTxtTypeH / 3
 
                     ReDim stMidashi3(VertCnt3)
                     ReDim TblFlag3(VertCnt3)
@@ -547,7 +542,6 @@ Partial Public Class Form1
                 datTextStart.ptX = FocusPntMake(stPolyline1).ptX
                 datTextStart.ptY = FocusPntMake(stPolyline1).ptY
 
-                TextHeight = 20 * siTxtTypeH / 3
 
                 ReDim stMidashi1(VertCnt1)
                 ReDim TblFlag1(VertCnt1)
@@ -575,7 +569,6 @@ Partial Public Class Form1
                 datTextStart.ptX = FocusPntMake(stPolyline2).ptX
                 datTextStart.ptY = FocusPntMake(stPolyline2).ptY
 
-                TextHeight = 20 * siTxtTypeH / 3
 
                 ReDim stMidashi2(VertCnt2)
                 ReDim TblFlag2(VertCnt2)
@@ -605,7 +598,6 @@ Partial Public Class Form1
                     datTextStart.ptX = FocusPntMake(stPolyline3).ptX
                     datTextStart.ptY = FocusPntMake(stPolyline3).ptY
 
-                    TextHeight = 20 * siTxtTypeH / 3
 
                     ReDim stMidashi3(VertCnt3)
                     ReDim TblFlag3(VertCnt3)

@@ -13,7 +13,7 @@ Partial Public Class Form1
 
         '○変数宣言------------------------------------------------------------------
         Dim ii, iKosu, iFlg1, iFlg2, iKosu1, iFlg3, iFlg4, iKosu2 As Integer
-        Dim dPointSX, dPointSY, dPointEX, dPointEY, dHeightS1, dHeightE1, dHeightSS2, dHeightES2, dHeightA3 As Double
+        Dim dPointSX, dPointSY, dPointEX, dPointEY, dHeightS1, dHeightE1, dHeightSS2, dHeightA3 As Double
         Dim dPointMX, dPointMY As Double
         Dim iFirst, iSecond As Integer
         Dim stLine1() As Hairetsu.Line
@@ -76,7 +76,6 @@ Partial Public Class Form1
             dHeightS1 = Math.Round(stTrape1(ii).StHgt / 1000 - sMinHgt, 3)
             dHeightE1 = Math.Round(stTrape1(ii).EnHgt / 1000 - sMinHgt, 3)
             dHeightSS2 = Math.Round(stTrape1(ii).SameEnHgt / 1000 - sMinHgt, 3)
-            dHeightES2 = stTrape1(ii).PreHgt / 1000
             dHeightA3 = Math.Round(stTrape1(ii).AftHgt / 1000 - sMinHgt, 3)
 
             If dHeightE1 < dSepLbl And dHeightSS2 = dSepLbl Then
@@ -108,7 +107,6 @@ Partial Public Class Form1
             dHeightS1 = Math.Round(stTrape1(ii).StHgt / 1000 - sMinHgt, 3)
             dHeightE1 = Math.Round(stTrape1(ii).EnHgt / 1000 - sMinHgt, 3)
             dHeightSS2 = Math.Round(stTrape1(ii).SameStHgt / 1000 - sMinHgt, 3)
-            dHeightES2 = stTrape1(ii).PreHgt / 1000
             If dHeightSS2 >= dSepLbl And dHeightS1 < dSepLbl Then
                 iFlg3 = ii
                 iFlg4 = 1

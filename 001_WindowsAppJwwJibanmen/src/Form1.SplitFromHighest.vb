@@ -31,7 +31,6 @@ Partial Public Class Form1
         Dim dCrossEdHgt As Double
         Dim dCrossSameStHgt As Double
         Dim dCrossSameEnHgt As Double
-        Dim dCrossPreHgt As Double
         Dim dCrossAftHgt As Double
         Dim dCrossLength As Double
         Dim dLength As Double
@@ -78,7 +77,6 @@ Partial Public Class Form1
             dCrossStHgt = Math.Round(stTrape1_12(i).StHgt / 1000 - sMaxHgt, 3)
             dCrossEdHgt = Math.Round(stTrape1_12(i).EnHgt / 1000 - sMaxHgt, 3)
             dCrossSameEnHgt = Math.Round(stTrape1_12(i).SameEnHgt / 1000 - sMaxHgt, 3)
-            dCrossPreHgt = stTrape1_12(i).PreHgt / 1000
             dCrossAftHgt = Math.Round(stTrape1_12(i).AftHgt / 1000 - sMaxHgt, 3)
 
             If dCrossEdHgt > -3 And dCrossSameEnHgt = aCrossLine Then
@@ -98,7 +96,6 @@ Partial Public Class Form1
             dCrossStHgt = Math.Round(stTrape1_12(i).StHgt / 1000 - sMaxHgt, 3)
             dCrossEdHgt = Math.Round(stTrape1_12(i).EnHgt / 1000 - sMaxHgt, 3)
             dCrossSameStHgt = Math.Round(stTrape1_12(i).SameStHgt / 1000 - sMaxHgt, 3)
-            dCrossPreHgt = stTrape1_12(i).PreHgt / 1000
 
             If dCrossSameStHgt <= aCrossLine And dCrossStHgt > aCrossLine Then
                 iBtmNum = i : iBtmSpec = 1 : iCount += 1 : Exit For

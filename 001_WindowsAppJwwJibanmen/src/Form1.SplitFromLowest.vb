@@ -50,7 +50,7 @@ Partial Public Class Form1
 
         Next
 
-        Dim StHgt, EnHgt, SameStHgt, SameEnHgt, PreHgt, AftHgt As Double
+        Dim StHgt, EnHgt, SameStHgt, SameEnHgt, AftHgt As Double
         Dim FstNum, ScndNum As Integer
         Dim SptMnr, SptRnn, SptCnt As Integer
         Dim i_1, i_2 As Integer
@@ -66,7 +66,6 @@ Partial Public Class Form1
             StHgt = Math.Round(stTrapeSp(i).StHgt / 1000 - sMinHgt, 3)
             EnHgt = Math.Round(stTrapeSp(i).EnHgt / 1000 - sMinHgt, 3)
             SameEnHgt = Math.Round(stTrapeSp(i).SameEnHgt / 1000 - sMinHgt, 3)
-            PreHgt = stTrapeSp(i).PreHgt / 1000
             AftHgt = Math.Round(stTrapeSp(i).AftHgt / 1000 - sMinHgt, 3)
 
             If EnHgt < 3 And SameEnHgt = 3 Then
@@ -99,7 +98,6 @@ Partial Public Class Form1
             StHgt = Math.Round(stTrapeSp(i).StHgt / 1000 - sMinHgt, 3)
             EnHgt = Math.Round(stTrapeSp(i).EnHgt / 1000 - sMinHgt, 3)
             SameStHgt = Math.Round(stTrapeSp(i).SameStHgt / 1000 - sMinHgt, 3)
-            PreHgt = stTrapeSp(i).PreHgt / 1000
 
             If SameStHgt >= 3 And StHgt < 3 Then
                 ScndNum = i

@@ -7,17 +7,11 @@ Partial Public Class TextWork
     ''' </summary>
     Public Sub AcadOut()
         Dim Acad As AutoCAD.AcadApplication = Nothing
-        Dim ArPoint(0) As Object
-        Dim ArPoint2(0) As Object
         Dim ArPnt1(2) As Double
         Dim ArPnt2(2) As Double
         Dim ArPnt3(2) As Double
         Dim ArPnt4(2) As Double
         Dim BasePoint(2) As Double
-        Dim ArRng(3) As Double
-        Dim ArMoji(9) As String
-        Dim ArMoji1(9) As String
-        Dim ArMojiN(9) As Integer
 
         Dim LineStr As Object
         Dim StPosX As Double, StPosY As Double

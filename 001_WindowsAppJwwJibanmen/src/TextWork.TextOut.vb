@@ -6,10 +6,6 @@ Imports System.Text
 Partial Public Class TextWork
 
     Public Sub TextOut()
-        Dim In_Data(3) As Double
-        Dim FindRng(9) As String
-        Dim EachRng(9) As String
-        Dim EachLngth(9) As Integer
 
         Dim iNumEnd As Integer
         Dim iLyrCpy As Integer

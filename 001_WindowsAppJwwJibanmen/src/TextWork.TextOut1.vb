@@ -7,10 +7,6 @@ Partial Public Class TextWork
     ''' "#" is dropped.
     ''' </summary>
     Sub TextOut1()
-        Dim db1(3) As Double
-        Dim sLayer(9) As String
-        Dim sLayer2(9) As String
-        Dim iLayer(9) As Integer
 
         Dim I As Integer
         Dim j As Integer

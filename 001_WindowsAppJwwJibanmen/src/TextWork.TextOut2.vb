@@ -4,10 +4,8 @@ Partial Public Class TextWork
     Public Sub TextOut2()
         Dim i, k, j As Integer
 
-        Dim p1(3) As Double
         Dim sBlkStr1(9) As String
         Dim sBlkStr2(9) As String
-        Dim iNumLn1(9) As Integer
 
         Dim Lx1, Ly1, Lx2, Ly2, Lx3, Ly3 As Double
         Dim Rx, Ry As Double

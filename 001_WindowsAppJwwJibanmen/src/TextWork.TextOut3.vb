@@ -9,10 +9,6 @@ Partial Public Class TextWork
     ''' "#" fills that slot instead of growing the array.
     ''' </summary>
     Public Sub TextOut3()
-        Dim stPg(3) As Double
-        Dim sStr(9) As String
-        Dim sLyrNm(9) As String
-        Dim iLyrNo(9) As Integer
         Dim Str As String
         Dim Sx As Double
         Dim Sy As Double

@@ -4,9 +4,7 @@ Partial Public Class TextWork
         '4) 各レイヤー名のスタート位置とエンドを把握
         Dim iLyrStEn(15) As Integer
         Dim sLyrNm(15) As String
-        Dim iLen As Integer
         Dim i As Integer
-        iLen = sLayerScale.Length
         i = 0
         ' The line must hold 16 space-separated values after the two-letter tag. The search starts
         ' at 2 to skip that tag.
@@ -32,12 +30,10 @@ Partial Public Class TextWork
     Dim sCD(9) As String
     Dim iCngScale As Double
     Public Sub TextIn()
-        Dim ptS(3) As Double
         Dim i As Integer, j As Integer, k As Integer
         Dim ln As Integer
         Dim line As String
         Dim midLen(9) As Integer
-        Dim iLen As Integer
         Dim iStartX As Integer, iStartY As Integer
         Dim sLengthX As String, sLengthY As String
 
@@ -111,7 +107,6 @@ Partial Public Class TextWork
             ' Each table takes 10 values after a three-letter tag. Longer tags with the same start
             ' also match, and the last matching line wins.
             If Left(line, 3) = "hcw" Then
-                iLen = line.Length
                 j = 0
                 midLen(0) = line.IndexOf(" ", 3)
                 j = 1
@@ -127,7 +122,6 @@ Partial Public Class TextWork
                 sCW(9) = line.Substring(midLen(j - 1))
             End If
             If Left(line, 3) = "hch" Then
-                iLen = line.Length
                 j = 0
                 midLen(0) = line.IndexOf(" ", 3)
                 j = 1
@@ -143,7 +137,6 @@ Partial Public Class TextWork
                 sCH(9) = line.Substring(midLen(j - 1))
             End If
             If Left(line, 3) = "hcd" Then
-                iLen = line.Length
                 j = 0
                 midLen(0) = line.IndexOf(" ", 3)
                 j = 1

@@ -11,8 +11,6 @@ Public Class Form1
 
     Public Property TextNum As Integer
 
-    Dim iLyrNm(15) As Double
-
     ''' <summary>
     ''' Splits a header line into sixteen space-separated fields. The search starts at index 2 so
     ''' the two-letter prefix is skipped. The line needs at least sixteen spaces from index 2 on.
@@ -21,9 +19,7 @@ Public Class Form1
     Public Function LayerSep(ByVal sLayerScale As String) As String()
 
         Dim i As Integer, Num(15) As Integer
-        Dim sLayerNm(15) As String, lenFrmt As Integer
-
-        lenFrmt = sLayerScale.Length
+        Dim sLayerNm(15) As String
 
         i = 0
         Num(0) = sLayerScale.IndexOf(" ", 2)
@@ -43,8 +39,6 @@ Public Class Form1
 
     End Function
 
-    Dim iCngScale As Double
-
     ''' <summary>
     ''' Splits a "ch" text line into four numeric fields (X and Y first) and the text. Only the
     ''' first five spaces split, so spaces inside the text stay in field 4. For example, ch 10 20 1
@@ -53,9 +47,7 @@ Public Class Form1
     Public Function StrngSep(ByVal sLayerScale As String) As String()
 
         Dim i As Integer, Num(4) As Integer
-        Dim sLayerNm(4) As String, lenFrmt As Integer
-
-        lenFrmt = sLayerScale.Length
+        Dim sLayerNm(4) As String
 
         i = 0
         Num(0) = sLayerScale.IndexOf(" ", 2)
@@ -136,10 +128,9 @@ Public Class Form1
         Dim Num As Integer, sLayerScale As String
         Dim sLayerOne As String
         Dim sLayerNmW(9) As String, sLayerNmH(9) As String, sLayerNmD(9) As String
-        Dim DrwScl(15) As Double, PageSize(3) As Double
+        Dim DrwScl(15) As Double
         Dim ckNum(9) As Integer
         Dim sAreaCntnsW(4) As String, sAreaCntnsH(4) As String, sAreaCntnsD(4) As String
-        Dim sLineCntnsHF(4) As String, sLineCntnsHU(4) As String, sLineCntnsHM(4) As String
 
         ' Encoding.Default is the system ANSI code page, the same encoding used when the file is
         ' written back.
@@ -528,7 +519,6 @@ Public Class Form1
     ''' </summary>
     Public Sub TextOut()
 
-        Dim PageSize(3) As Double
         Dim sLayerNmW(9) As String, sLayerNmH(9) As String
         Dim ckNum(9) As Integer
         Dim i As Integer, n As Integer, iEnd As Integer
@@ -940,13 +930,10 @@ Public Class Form1
     Public Sub AcadOut()
 
         Dim AcadApp As AutoCAD.AcadApplication = Nothing
-        Dim pts(0) As Object
-        Dim pts2(0) As Object
         Dim stPnt(2) As Double
         Dim enPnt(2) As Double
         Dim stPntCir(2) As Double
         Dim txtPnt(2) As Double
-        Dim PageSize(3) As Double
         Dim sLayerNmW(9) As String, sLayerNmH(9) As String
         Dim ckNum(9) As Integer
 
