@@ -29,7 +29,7 @@ Partial Public Class TextWork
         Dim intTriangle As Integer
         Dim OffsetTriangle As Single
 
-        Dim Canter As Single
+        Dim dCircleR As Single
         Dim OffsetX As Double
         Dim OffsetY As Double
 
@@ -176,12 +176,12 @@ FOUT_ABT:
 
                     '円(始点を起筆風に)
 
-                    Canter = sTextH / 5
+                    dCircleR = sTextH / 5
 
                     ArPnt3(0) = StPosX : ArPnt3(1) = StPosY : ArPnt3(2) = 0
 
                     With Acad
-                        .ActiveDocument.ModelSpace.AddCircle(ArPnt3, Canter)
+                        .ActiveDocument.ModelSpace.AddCircle(ArPnt3, dCircleR)
                     End With
 
                 End If
@@ -406,13 +406,13 @@ FOUT_ABT:
 
             ' The radius is 0.6 of the scaled text height. For example, siTxtTypeH 300 and iScale
             ' 100 give 1.8.
-            Canter = siTxtTypeH / iScale * 1.2 / 2
+            dCircleR = siTxtTypeH / iScale * 1.2 / 2
 
 
             ArPnt3(0) = AvgX + stCadNumStr.Length * siTxtTypeW / iScale / 4 : ArPnt3(1) = AvgY + sTextH / iScale / 2 : ArPnt3(2) = 0
 
             With Acad
-                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, Canter)
+                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, dCircleR)
             End With
 
 
@@ -449,7 +449,7 @@ FOUT_ABT:
                 .ActiveDocument.ModelSpace.AddText(stCadNumStr, BasePoint, sTextH)
             End With
 
-            Canter = sTextH / 10
+            dCircleR = sTextH / 10
 
             'ベースライン1
             For j = 0 To 3
@@ -522,12 +522,12 @@ FOUT_ABT:
             ' The radius is the sTextH / 10 set before the loop.
             ArPnt3(0) = StPosX + ArPnt4(0) : ArPnt3(1) = StPosY + ArPnt4(1) : ArPnt3(2) = 0
             With Acad
-                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, Canter)
+                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, dCircleR)
             End With
 
             ArPnt3(0) = EnPosX + ArPnt4(0) : ArPnt3(1) = EnPosY + ArPnt4(1) : ArPnt3(2) = 0
             With Acad
-                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, Canter)
+                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, dCircleR)
             End With
 
             'テキスト
@@ -621,13 +621,13 @@ FOUT_Table:
                 .ActiveDocument.ModelSpace.AddText(stCadNumStr, BasePoint, sTextH)
             End With
 
-            Canter = siTxtTypeH / iScale * 1.2 / 2
+            dCircleR = siTxtTypeH / iScale * 1.2 / 2
 
             ' The circle centre is a quarter of the estimated width right of the text insertion
             ' point and a little over half a text height above it.
             ArPnt3(0) = StPosX + stCadNumStr.ToString.Length * siTxtTypeW / iScale / 4 + ArPnt4(0) : ArPnt3(1) = StPosY + siTxtTypeH / iScale / 2 * 1.07 + ArPnt4(1) : ArPnt3(2) = 0
             With Acad
-                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, Canter)
+                .ActiveDocument.ModelSpace.AddCircle(ArPnt3, dCircleR)
             End With
 
         End If

@@ -26,8 +26,8 @@ Partial Public Class TextWork
         Dim WkAngleX As Double
         Dim WkAngleY As Double
         Dim iBngflg As Integer
-        Dim str_kakudo As String
-        Dim iManNengou As Integer
+        Dim sAvgFloor As String
+        Dim iWholeAvg As Integer
 
         Dim ibl As Integer '配列数を保持
         Dim TrpCmd As String
@@ -36,7 +36,7 @@ Partial Public Class TextWork
         Dim ArrI As String
         Dim iLastRow As Integer
         Dim AveRowAdjust As Single
-        Dim fYukiR As Single
+        Dim dCircleR As Single
         Dim dMaxLngW As Double
 
         ' Every append in this method writes into the last slot and then grows the array by one,
@@ -217,10 +217,10 @@ Partial Public Class TextWork
                 ' the text height in scaled units.
                 If irr = 0 Then
                     '塗りつぶし追加
-                    fYukiR = siTxtTypeH / 5 / iScale
+                    dCircleR = siTxtTypeH / 5 / iScale
 
                     ibl = UBound(sArrayJ, 1)
-                    sArrayJ(ibl) = "ci " & WkX1 & " " & WkY1 & " " & fYukiR & " " & 0 & " " & 360
+                    sArrayJ(ibl) = "ci " & WkX1 & " " & WkY1 & " " & dCircleR & " " & 0 & " " & 360
                     ReDim Preserve sArrayJ(ibl + 1)
 
 
@@ -419,7 +419,7 @@ Partial Public Class TextWork
             ReDim Preserve sArrayJ(ibl + 1)
             ' The two "ci" entries at the ends of SunpMain are half the size of the one on the
             ' leader line.
-            fYukiR = siTxtTypeH / 10 / iScale
+            dCircleR = siTxtTypeH / 10 / iScale
 
             For irr = 0 To 3
 
@@ -482,12 +482,12 @@ Partial Public Class TextWork
             ReDim Preserve sArrayJ(ibl + 1)
 
             ibl = UBound(sArrayJ, 1)
-            sArrayJ(ibl) = "ci " & WkX1 & " " & WkY1 & " " & fYukiR & " " & 0 & " " & 360
+            sArrayJ(ibl) = "ci " & WkX1 & " " & WkY1 & " " & dCircleR & " " & 0 & " " & 360
 
             ReDim Preserve sArrayJ(ibl + 1)
 
             ibl = UBound(sArrayJ, 1)
-            sArrayJ(ibl) = "ci " & WkX2 & " " & WkY2 & " " & fYukiR & " " & 0 & " " & 360
+            sArrayJ(ibl) = "ci " & WkX2 & " " & WkY2 & " " & dCircleR & " " & 0 & " " & 360
 
             ReDim Preserve sArrayJ(ibl + 1)
 
@@ -740,47 +740,47 @@ Partial Public Class TextWork
         sArrayJ(ibl) = "ch " & WkX1 & " " & WkY1 & " " & 1 & " " & 0 & " " & Chr(34) & TrpCmd
         ReDim Preserve sArrayJ(ibl + 1)
 
-        ' An average ending in "000" sets iManNengou to 1, which suppresses all three optional
+        ' An average ending in "000" sets iWholeAvg to 1, which suppresses all three optional
         ' cells; the three fixed strokes are drawn either way.
         If Right(TrpCmd, 3) = "000" Then
-            iManNengou = 1
+            iWholeAvg = 1
         Else
-            iManNengou = 0
+            iWholeAvg = 0
         End If
 
-        Dim Line4 As Double
+        Dim dAvgFloor As Double
         ' Double.Parse throws on text that is not a number in the current culture, while the
         ' checks below use Val, which reads only the leading numeric part. Floor rounds toward
         ' minus infinity, so -0.25 gives -1, and "-1" counts as two characters.
-        Line4 = Math.Floor(Double.Parse(TrpCmd))
+        dAvgFloor = Math.Floor(Double.Parse(TrpCmd))
 
-        str_kakudo = Line4.ToString
+        sAvgFloor = dAvgFloor.ToString
 
         '整数部分の桁数が0または負の場合の分岐処理ではなく”0”を出力する部分の修正
 
         If Val(TrpCmd) < 0 Then
-            If str_kakudo.Length = 0 Then
+            If sAvgFloor.Length = 0 Then
                 iLastRow = 0
-            ElseIf str_kakudo.Length = 5 Then
+            ElseIf sAvgFloor.Length = 5 Then
                 iLastRow = 6
-            ElseIf str_kakudo.Length = 6 Then
+            ElseIf sAvgFloor.Length = 6 Then
                 iLastRow = 7
-            ElseIf str_kakudo.Length = 7 Then
+            ElseIf sAvgFloor.Length = 7 Then
                 iLastRow = 8
             Else
-                iLastRow = str_kakudo.Length
+                iLastRow = sAvgFloor.Length
             End If
         Else
-            If str_kakudo.Length = 0 Then
+            If sAvgFloor.Length = 0 Then
                 iLastRow = 0
-            ElseIf str_kakudo.Length = 4 Then
+            ElseIf sAvgFloor.Length = 4 Then
                 iLastRow = 5
-            ElseIf str_kakudo.Length = 5 Then
+            ElseIf sAvgFloor.Length = 5 Then
                 iLastRow = 6
-            ElseIf str_kakudo.Length = 6 Then
+            ElseIf sAvgFloor.Length = 6 Then
                 iLastRow = 7
             Else
-                iLastRow = str_kakudo.Length
+                iLastRow = sAvgFloor.Length
             End If
         End If
 
@@ -789,7 +789,7 @@ Partial Public Class TextWork
         ' position set just above. Moving these blocks after the next table label would shift
         ' them. Each cell is (siTxtTypeW + siTxtTypeD) / iScale / 2 wide, and cell n starts at
         ' WkX1 + n * width.
-        If Val(TrpCmd) < 0 And iManNengou = 0 And Left(Right(sAverage, 4), 1) = "9" And Left(Right(sAverage, 5), 1) = "9" Then
+        If Val(TrpCmd) < 0 And iWholeAvg = 0 And Left(Right(sAverage, 4), 1) = "9" And Left(Right(sAverage, 5), 1) = "9" Then
             '下段地盤の平均が10代の場合
             WkX2 = WkX1 + (iLastRow + 3 + 1 + AveRowAdjust - 3) * (siTxtTypeW + siTxtTypeD) / iScale / 2 '・ここ修正
             WkY2 = WkY1 + siTxtTypeH / iScale
@@ -811,7 +811,7 @@ Partial Public Class TextWork
 
         End If
 
-        If Val(TrpCmd) < 0 And iManNengou = 0 And Left(Right(sAverage, 4), 1) = "9" Then
+        If Val(TrpCmd) < 0 And iWholeAvg = 0 And Left(Right(sAverage, 4), 1) = "9" Then
             '下段地盤の平均（小数点第一位）が10代の場合
             WkX2 = WkX1 + (iLastRow + 3 + 1 + AveRowAdjust - 2) * (siTxtTypeW + siTxtTypeD) / iScale / 2 '・ここ修正
             WkY2 = WkY1 + siTxtTypeH / iScale
@@ -830,7 +830,7 @@ Partial Public Class TextWork
         End If
 
 
-        If Val(TrpCmd) < 0 And iManNengou = 0 Then
+        If Val(TrpCmd) < 0 And iWholeAvg = 0 Then
             '下段地盤の平均（小数点第二位）が10代の場合
             WkX2 = WkX1 + (iLastRow + 3 + 1 + AveRowAdjust - 1) * (siTxtTypeW + siTxtTypeD) / iScale / 2 '・ここ修正
             WkY2 = WkY1 + siTxtTypeH / iScale

@@ -9,19 +9,19 @@ Partial Public Class TextWork
 
         Dim Lx1, Ly1, Lx2, Ly2, Lx3, Ly3 As Double
         Dim Rx, Ry As Double
-        Dim iMaxNumb, iQuesticOn As Integer
+        Dim iMaxNumb, iWholeAvg As Integer
         Dim IndxInt, iIndx As Integer
         Dim IntStr As String
         Dim siIntStr As Single = 0
         Dim dAveX, dAveY As Double
-        Dim dSupps As Single
+        Dim dCircleR As Single
         Dim [iS] As Integer
 
 
         Dim xx As Double
         Dim yy As Double
 
-        Dim iOutLineColar As Integer
+        Dim iOutLineColor As Integer
         Dim iRedData As Integer
         Dim iGreenData As Integer
         Dim iBlueData As Integer
@@ -369,9 +369,9 @@ Partial Public Class TextWork
                 ' Only the first leader line gets a full circle (0 to 360) at its start, with
                 ' radius a fifth of the text height.
                 If k = 0 Then
-                    dSupps = (siTxtTypeH / 5 / iScale)
+                    dCircleR = (siTxtTypeH / 5 / iScale)
                     iMaxNumb = UBound(sArrayJ)
-                    sArrayJ(iMaxNumb) = "ci " & Lx1 & " " & Ly1 & " " & dSupps & " " & 0 & " " & 360
+                    sArrayJ(iMaxNumb) = "ci " & Lx1 & " " & Ly1 & " " & dCircleR & " " & 0 & " " & 360
                     ReDim Preserve sArrayJ(iMaxNumb + 1)
                 End If
 
@@ -611,7 +611,7 @@ Partial Public Class TextWork
             sArrayJ(iMaxNumb) = "lt" & 1
             ReDim Preserve sArrayJ(iMaxNumb + 1)
 
-            dSupps = (siTxtTypeH / 10 / iScale)
+            dCircleR = (siTxtTypeH / 10 / iScale)
             For k = 0 To 3
                 xx = stTouei2(i).Square(k).StPoint.ptX
                 yy = stTouei2(i).Square(k).StPoint.ptY
@@ -670,13 +670,13 @@ Partial Public Class TextWork
             '現況両端
             '左端
             iMaxNumb = UBound(sArrayJ)
-            ' dSupps was set to a tenth of the text height before the loop, so these end circles
+            ' dCircleR was set to a tenth of the text height before the loop, so these end circles
             ' are half the size of the leader circle.
-            sArrayJ(iMaxNumb) = "ci " & Lx1 & " " & Ly1 & " " & dSupps & " " & 0 & " " & 360
+            sArrayJ(iMaxNumb) = "ci " & Lx1 & " " & Ly1 & " " & dCircleR & " " & 0 & " " & 360
             ReDim Preserve sArrayJ(iMaxNumb + 1)
             '右端
             iMaxNumb = UBound(sArrayJ)
-            sArrayJ(iMaxNumb) = "ci " & Lx2 & " " & Ly2 & " " & dSupps & " " & 0 & " " & 360
+            sArrayJ(iMaxNumb) = "ci " & Lx2 & " " & Ly2 & " " & dCircleR & " " & 0 & " " & 360
             ReDim Preserve sArrayJ(iMaxNumb + 1)
 
             '延長距離
@@ -915,19 +915,19 @@ Partial Public Class TextWork
         sArrayJ(iMaxNumb) = "ch " & Lx1 & " " & Ly1 & " " & 1 & " " & 0 & " " & Chr(34) & sBlkStr1(0)
         ReDim Preserve sArrayJ(iMaxNumb + 1)
 
-        ' iQuesticOn is 1 only when the average text ends in "000"; the extra slashes below are
+        ' iWholeAvg is 1 only when the average text ends in "000"; the extra slashes below are
         ' then skipped.
         If Right(sBlkStr1(0), 3) = "000" Then
-            iQuesticOn = 1
+            iWholeAvg = 1
         Else
-            iQuesticOn = 0
+            iWholeAvg = 0
         End If
 
-        Dim dZero9 As Double
+        Dim dAvgFloor As Double
         ' Double.Parse throws if sAverage2 is not a number in the current culture. Flooring a
         ' negative value goes away from zero, e.g. -0.5 gives "-1", two characters.
-        dZero9 = Math.Floor(Double.Parse(sBlkStr1(0)))
-        sBlkStr2(1) = dZero9.ToString()
+        dAvgFloor = Math.Floor(Double.Parse(sBlkStr1(0)))
+        sBlkStr2(1) = dAvgFloor.ToString()
 
         ' iIndx is the character column where the integer part ends. Integer parts of 4 to 6
         ' digits count one extra position, and the same for 5 to 7 characters when a minus sign is
@@ -960,7 +960,7 @@ Partial Public Class TextWork
 
         '面積集計　都合３箇所に追加
 
-        If Val(sBlkStr1(0)) < 0 And iQuesticOn = 0 And Left(Right(sAverage2, 4), 1) = "9" And Left(Right(sAverage2, 5), 1) = "9" Then
+        If Val(sBlkStr1(0)) < 0 And iWholeAvg = 0 And Left(Right(sAverage2, 4), 1) = "9" And Left(Right(sAverage2, 5), 1) = "9" Then
 
             '(1)-I
             Lx2 = Lx1 + ((iIndx + 3 + 1 + siIntStr - 3) * (siTxtTypeW + siTxtTypeD) / iScale / 2)
@@ -988,7 +988,7 @@ Partial Public Class TextWork
 
         '面積集計　都合３箇所に追加
 
-        If Val(sBlkStr1(0)) < 0 And iQuesticOn = 0 And Left(Right(sAverage2, 4), 1) = "9" Then
+        If Val(sBlkStr1(0)) < 0 And iWholeAvg = 0 And Left(Right(sAverage2, 4), 1) = "9" Then
 
             Lx2 = Lx1 + ((iIndx + 3 + 1 + siIntStr - 2) * (siTxtTypeW + siTxtTypeD) / iScale / 2)
             Ly2 = Ly1 + (siTxtTypeH / iScale)
@@ -1010,7 +1010,7 @@ Partial Public Class TextWork
 
         '面積集計　都合２箇所に追加
 
-        If Val(sBlkStr1(0)) < 0 And iQuesticOn = 0 Then
+        If Val(sBlkStr1(0)) < 0 And iWholeAvg = 0 Then
 
             Lx2 = Lx1 + ((iIndx + 3 + 1 + siIntStr - 1) * (siTxtTypeW + siTxtTypeD) / iScale / 2)
             Ly2 = Ly1 + (siTxtTypeH / iScale)
@@ -1104,9 +1104,9 @@ Partial Public Class TextWork
         iBlueData = [iS]
 
         ' Packs the colour as R + G×256 + B×65536, e.g. a grey of 128 gives 8421504.
-        iOutLineColar = iRedData + (iGreenData * &H100) + (iBlueData * &H100 * &H100)
+        iOutLineColor = iRedData + (iGreenData * &H100) + (iBlueData * &H100 * &H100)
 
-        sBlkStr1(0) = iOutLineColar.ToString
+        sBlkStr1(0) = iOutLineColor.ToString
         iMaxNumb = UBound(sArrayJ)
         ' This colour line comes before the "sl" lines so the fills use it.
         sArrayJ(iMaxNumb) = "lc10 " & sBlkStr1(0)

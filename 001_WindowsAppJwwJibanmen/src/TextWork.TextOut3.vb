@@ -24,10 +24,10 @@ Partial Public Class TextWork
         Dim LayerCnt As Integer
         Dim i As Integer
         Dim j As Integer
-        Dim ouou3 As Double
-        Dim ouou4 As Double
+        Dim dWkX As Double
+        Dim dWkY As Double
         Dim kari As Integer
-        Dim Kagen As Single
+        Dim dCircleR As Single
         Dim charNumW As Integer
 
         Dim ptXX As Double
@@ -35,8 +35,8 @@ Partial Public Class TextWork
         Dim uvX As Double
         Dim uvY As Double
 
-        Dim TestSun3 As Double
-        Dim jjj As Double
+        Dim dWk4 As Double
+        Dim dWk3 As Double
         Dim WordStr As String
         Dim SetSpace As Single
         Dim Lvl1Len As Double
@@ -252,9 +252,9 @@ Partial Public Class TextWork
 
                 ' A circle of one fifth text height marks the start of the first leader line.
                 If j = 0 Then
-                    Kagen = Hairetsu.siTxtTypeH / 5 / Hairetsu.iScale
+                    dCircleR = Hairetsu.siTxtTypeH / 5 / Hairetsu.iScale
                     LayerCnt = UBound(Hairetsu.sArrayJ)
-                    Hairetsu.sArrayJ(LayerCnt) = "ci " & d_x & " " & d_y & " " & Kagen & " " & 0 & " " & 360
+                    Hairetsu.sArrayJ(LayerCnt) = "ci " & d_x & " " & d_y & " " & dCircleR & " " & 0 & " " & 360
                     ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
                 End If
             Next j
@@ -390,10 +390,10 @@ Partial Public Class TextWork
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             WordStr = "▽設計GL"
-            ouou3 = Hairetsu.siTxtTypeW * 0.25 / Hairetsu.iScale
+            dWkX = Hairetsu.siTxtTypeW * 0.25 / Hairetsu.iScale
             LayerCnt = UBound(Hairetsu.sArrayJ)
 
-            Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx + ouou3 & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & WordStr
+            Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx + dWkX & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & WordStr
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             If i = 0 Then
@@ -410,14 +410,14 @@ Partial Public Class TextWork
                 WordStr = "③"
                 LayerCnt = UBound(Hairetsu.sArrayJ)
 
-                Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx + ouou3 & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & WordStr
+                Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx + dWkX & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & WordStr
                 ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
             End If
             LayerCnt = UBound(Hairetsu.sArrayJ)
             Hairetsu.sArrayJ(LayerCnt) = "lt" & 1
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
-            Kagen = Hairetsu.siTxtTypeH / 10 / Hairetsu.iScale
+            dCircleR = Hairetsu.siTxtTypeH / 10 / Hairetsu.iScale
 
             For j = 0 To 3
                 Sx = Hairetsu.stTouei3(i).Square(j).StPoint.ptX
@@ -436,10 +436,10 @@ Partial Public Class TextWork
                     ' "1.250". The text runs vertically (direction 0 1) and moves down by a
                     ' quarter of its nominal width to centre on the side.
                     Str = Format(Hairetsu.stTrape3(i).StHgt / 1000, "0.000")
-                    ouou4 = Hairetsu.siTxtTypeW * Str.Length * 0.5 * 0.5 / Hairetsu.iScale
+                    dWkY = Hairetsu.siTxtTypeW * Str.Length * 0.5 * 0.5 / Hairetsu.iScale
 
                     LayerCnt = UBound(Hairetsu.sArrayJ)
-                    Hairetsu.sArrayJ(LayerCnt) = "ch " & d_x & " " & d_y - ouou4 & " " & 0 & " " & 1 & " " & Chr(34) & Str
+                    Hairetsu.sArrayJ(LayerCnt) = "ch " & d_x & " " & d_y - dWkY & " " & 0 & " " & 1 & " " & Chr(34) & Str
                     ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
                 End If
@@ -450,11 +450,11 @@ Partial Public Class TextWork
 
                     ' The end height is shifted 1.05 text widths to the right of the side's
                     ' midpoint.
-                    ouou3 = Hairetsu.siTxtTypeW * 1.05 / Hairetsu.iScale
-                    ouou4 = Hairetsu.siTxtTypeW * Str.Length * 0.5 * 0.5 / Hairetsu.iScale
+                    dWkX = Hairetsu.siTxtTypeW * 1.05 / Hairetsu.iScale
+                    dWkY = Hairetsu.siTxtTypeW * Str.Length * 0.5 * 0.5 / Hairetsu.iScale
 
                     LayerCnt = UBound(Hairetsu.sArrayJ)
-                    Hairetsu.sArrayJ(LayerCnt) = "ch " & d_x + ouou3 & " " & d_y - ouou4 & " " & 0 & " " & 1 & " " & Chr(34) & Str
+                    Hairetsu.sArrayJ(LayerCnt) = "ch " & d_x + dWkX & " " & d_y - dWkY & " " & 0 & " " & 1 & " " & Chr(34) & Str
                     ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
                 End If
@@ -472,21 +472,21 @@ Partial Public Class TextWork
 
 
             LayerCnt = UBound(Hairetsu.sArrayJ)
-            ' Both dimension ends get circles of one tenth text height, using the Kagen set above.
-            Hairetsu.sArrayJ(LayerCnt) = "ci " & Sx & " " & Sy & " " & Kagen & " " & 0 & " " & 360
+            ' Both dimension ends get circles of one tenth text height, using the dCircleR set above.
+            Hairetsu.sArrayJ(LayerCnt) = "ci " & Sx & " " & Sy & " " & dCircleR & " " & 0 & " " & 360
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             LayerCnt = UBound(Hairetsu.sArrayJ)
-            Hairetsu.sArrayJ(LayerCnt) = "ci " & Ex & " " & Ey & " " & Kagen & " " & 0 & " " & 360
+            Hairetsu.sArrayJ(LayerCnt) = "ci " & Ex & " " & Ey & " " & dCircleR & " " & 0 & " " & 360
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             LayerCnt = UBound(Hairetsu.sArrayJ)
             Str = Format(Hairetsu.stTrape3(i).Lngth, "#,###")
-            ouou3 = Hairetsu.siTxtTypeW * Str.Length * 0.5 * 0.5 / Hairetsu.iScale
+            dWkX = Hairetsu.siTxtTypeW * Str.Length * 0.5 * 0.5 / Hairetsu.iScale
 
             ' The length text is centred on the dimension line by moving back a quarter of its
             ' nominal width.
-            Hairetsu.sArrayJ(LayerCnt) = "ch " & (Sx + Ex) / 2 - ouou3 & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & Str
+            Hairetsu.sArrayJ(LayerCnt) = "ch " & (Sx + Ex) / 2 - dWkX & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & Str
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             Sx = Hairetsu.stTouei3(i).SunpSubS.StPoint.ptX
@@ -498,10 +498,10 @@ Partial Public Class TextWork
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             Str = Hairetsu.stMidashi3(i).NumStr
-            ouou3 = Hairetsu.siTxtTypeW * 0.5 / Hairetsu.iScale
-            ouou4 = Hairetsu.siTxtTypeH * 1.25 / Hairetsu.iScale
+            dWkX = Hairetsu.siTxtTypeW * 0.5 / Hairetsu.iScale
+            dWkY = Hairetsu.siTxtTypeH * 1.25 / Hairetsu.iScale
             LayerCnt = UBound(Hairetsu.sArrayJ)
-            Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx - ouou3 & " " & Sy - ouou4 & " " & 1 & " " & 0 & " " & Chr(34) & Str
+            Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx - dWkX & " " & Sy - dWkY & " " & 1 & " " & 0 & " " & Chr(34) & Str
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
             Sx = Hairetsu.stTouei3(i).SunpSubE.StPoint.ptX
@@ -520,10 +520,10 @@ Partial Public Class TextWork
             Else
                 Str = Hairetsu.stMidashi3(i + 1).NumStr
             End If
-            ouou3 = Hairetsu.siTxtTypeW * 0.5 / Hairetsu.iScale
-            ouou4 = Hairetsu.siTxtTypeH * 1.25 / Hairetsu.iScale
+            dWkX = Hairetsu.siTxtTypeW * 0.5 / Hairetsu.iScale
+            dWkY = Hairetsu.siTxtTypeH * 1.25 / Hairetsu.iScale
             LayerCnt = UBound(Hairetsu.sArrayJ)
-            Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx - ouou3 & " " & Sy - ouou4 & " " & 1 & " " & 0 & " " & Chr(34) & Str
+            Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx - dWkX & " " & Sy - dWkY & " " & 1 & " " & 0 & " " & Chr(34) & Str
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
         Next i
 
@@ -683,19 +683,19 @@ Partial Public Class TextWork
         Hairetsu.sArrayJ(LayerCnt) = "ch " & Sx & " " & Sy & " " & 1 & " " & 0 & " " & Chr(34) & WordStr
         ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
-        ' TestSun3 is 1 when sAverage3 ends in "000". In that case none of the three conditional
+        ' dWk4 is 1 when sAverage3 ends in "000". In that case none of the three conditional
         ' stroke blocks below runs.
         If Microsoft.VisualBasic.Right(WordStr, 3) = "000" Then
-            TestSun3 = 1
+            dWk4 = 1
         Else
-            TestSun3 = 0
+            dWk4 = 0
         End If
 
         ' Double.Parse throws on a non-numeric sAverage3, which ends the method before the file is
         ' written. Math.Floor rounds toward negative infinity, so -0.123 becomes -1, whose text
         ' "-1" has the same length as "-0".
-        jjj = Math.Floor(Double.Parse(WordStr))
-        Str = jjj.ToString
+        dWk3 = Math.Floor(Double.Parse(WordStr))
+        Str = dWk3.ToString
 
         ' charNumW is the number of half-width cells in the integer part with one thousands
         ' separator counted. For example, 1234 gives "1234" (4) and 5 cells as in "1,234", and
@@ -719,7 +719,7 @@ Partial Public Class TextWork
         ' of sAverage3 to be "9", the next block needs only the 4th, and the third needs neither.
         ' Each block also writes one character of sAvrGL3 (5th, 4th and 3rd from the right
         ' respectively) 1.25 text heights below.
-        If Val(WordStr) < 0 And TestSun3 = 0 And Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Right(Hairetsu.sAverage3, 4), 1) = "9" And Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Right(Hairetsu.sAverage3, 5), 1) = "9" Then
+        If Val(WordStr) < 0 And dWk4 = 0 And Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Right(Hairetsu.sAverage3, 4), 1) = "9" And Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Right(Hairetsu.sAverage3, 5), 1) = "9" Then
             Ex = Sx + (charNumW + 3 + 1 + SetSpace - 3) * (Hairetsu.siTxtTypeW + Hairetsu.siTxtTypeD) / Hairetsu.iScale / 2
             Ey = Sy + Hairetsu.siTxtTypeH / Hairetsu.iScale
             ptXX = Sx + (charNumW + 3 + 1 + SetSpace - 3 + 1) * (Hairetsu.siTxtTypeW + Hairetsu.siTxtTypeD) / Hairetsu.iScale / 2 - Hairetsu.siTxtTypeD / Hairetsu.iScale / 2
@@ -735,7 +735,7 @@ Partial Public Class TextWork
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
         End If
 
-        If Val(WordStr) < 0 And TestSun3 = 0 And Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Right(Hairetsu.sAverage3, 4), 1) = "9" Then
+        If Val(WordStr) < 0 And dWk4 = 0 And Microsoft.VisualBasic.Left(Microsoft.VisualBasic.Right(Hairetsu.sAverage3, 4), 1) = "9" Then
             Ex = Sx + (charNumW + 3 + 1 + SetSpace - 2) * (Hairetsu.siTxtTypeW + Hairetsu.siTxtTypeD) / Hairetsu.iScale / 2
             Ey = Sy + Hairetsu.siTxtTypeH / Hairetsu.iScale
             ptXX = Sx + (charNumW + 3 + 1 + SetSpace - 2 + 1) * (Hairetsu.siTxtTypeW + Hairetsu.siTxtTypeD) / Hairetsu.iScale / 2 - Hairetsu.siTxtTypeD / Hairetsu.iScale / 2
@@ -751,7 +751,7 @@ Partial Public Class TextWork
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
         End If
 
-        If Val(WordStr) < 0 And TestSun3 = 0 Then
+        If Val(WordStr) < 0 And dWk4 = 0 Then
             Ex = Sx + (charNumW + 3 + 1 + SetSpace - 1) * (Hairetsu.siTxtTypeW + Hairetsu.siTxtTypeD) / Hairetsu.iScale / 2
             Ey = Sy + Hairetsu.siTxtTypeH / Hairetsu.iScale
             ptXX = Sx + (charNumW + 3 + 1 + SetSpace - 1 + 1) * (Hairetsu.siTxtTypeW + Hairetsu.siTxtTypeD) / Hairetsu.iScale / 2 - Hairetsu.siTxtTypeD / Hairetsu.iScale / 2
@@ -850,16 +850,16 @@ Partial Public Class TextWork
             Ex = Hairetsu.stTouei3(i).Square(0).EnPoint.ptX
             Ey = Hairetsu.stTouei3(i).Square(0).EnPoint.ptY
 
-            ouou3 = Hairetsu.stTouei3(i).Square(1).EnPoint.ptX
-            ouou4 = Hairetsu.stTouei3(i).Square(1).EnPoint.ptY
-            jjj = Hairetsu.stTouei3(i).Square(1).StPoint.ptX
-            TestSun3 = Hairetsu.stTouei3(i).Square(1).StPoint.ptY
+            dWkX = Hairetsu.stTouei3(i).Square(1).EnPoint.ptX
+            dWkY = Hairetsu.stTouei3(i).Square(1).EnPoint.ptY
+            dWk3 = Hairetsu.stTouei3(i).Square(1).StPoint.ptX
+            dWk4 = Hairetsu.stTouei3(i).Square(1).StPoint.ptY
 
             LayerCnt = UBound(Hairetsu.sArrayJ)
             ' The corners run Square(0) start, Square(0) end, Square(1) end, Square(1) start. When
             ' both sides run the same way, the fill outline therefore goes round the shape without
-            ' crossing. jjj and TestSun3 only hold coordinates here.
-            Hairetsu.sArrayJ(LayerCnt) = "sl " & Sx & " " & Sy & " " & Ex & " " & Ey & " " & ouou3 & " " & ouou4 & " " & jjj & " " & TestSun3
+            ' crossing. dWk3 and dWk4 only hold coordinates here.
+            Hairetsu.sArrayJ(LayerCnt) = "sl " & Sx & " " & Sy & " " & Ex & " " & Ey & " " & dWkX & " " & dWkY & " " & dWk3 & " " & dWk4
             ReDim Preserve Hairetsu.sArrayJ(LayerCnt + 1)
 
         Next i
