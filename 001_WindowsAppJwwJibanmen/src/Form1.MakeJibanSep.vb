@@ -128,8 +128,8 @@ Partial Public Class Form1
                 System.IO.File.WriteAllLines(sFilePathD, sArrayD, System.Text.Encoding.Default)
 
                 Dim datTextStart As Point
-                Dim dDmmyRst As Double
-                Dim dRestRng As Double
+                Dim dLstPtch1 As Double
+                Dim dLstPtch2 As Double
 
                 '左側分割線========================================================================================
 
@@ -388,17 +388,17 @@ Partial Public Class Form1
                 Call MBoxMake()
 
 
-                ' dDmmyRst and dRestRng start at 0 and are handed from one call to the next, so
+                ' dLstPtch1 and dLstPtch2 start at 0 and are handed from one call to the next, so
                 ' these calls must keep this order. The same holds for the table calls below.
-                Call ToueiMake1(dDmmyRst)
-                Call ToueiMake2(dDmmyRst, dRestRng)
-                If Tm = 3 Then Call ToueiMake3(dRestRng)
+                Call ToueiMake1(dLstPtch1)
+                Call ToueiMake2(dLstPtch1, dLstPtch2)
+                If Tm = 3 Then Call ToueiMake3(dLstPtch2)
 
                 '定尺=1800mmごとに区切って表を作成
 
                 Call TableMake1()
-                Call TableMake2(dDmmyRst)
-                If Tm = 3 Then Call TableMake3(dRestRng)
+                Call TableMake2(dLstPtch1)
+                If Tm = 3 Then Call TableMake3(dLstPtch2)
 
                 Call MyTextWork.TextOut1()
                 Call MyTextWork.TextOut2()
@@ -415,8 +415,8 @@ Partial Public Class Form1
                     '選択状態を得る
                     frmDialog4.GetFlg(iFlag)
                     If iFlag = 1 Then
-                        Dim ExcelReader As New ExcelWork()
-                        ExcelReader.ExcelNew()
+                        Dim xls As New ExcelWork()
+                        xls.ExcelNew()
                     ElseIf iFlag = 2 Then
                         ' Cancelling the file dialog shows Form4 again and reads the new choice;
                         ' a second cancel of the file dialog skips the export.
@@ -429,14 +429,14 @@ Partial Public Class Form1
                             Sheet = frmDialog5.TextBox1.Text
                             TopCell = frmDialog5.TextBox2.Text
                             ' The sheet name and top cell are passed as typed, with no checks.
-                            Dim ExcelReader As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
-                            ExcelReader.ExcelOpen()
+                            Dim xls As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
+                            xls.ExcelOpen()
                         Else
                             Form4.ShowDialog()
                             Form4.GetFlg(iFlag)
                             If iFlag = 1 Then
-                                Dim ExcelReader As New ExcelWork()
-                                ExcelReader.ExcelNew()
+                                Dim xls As New ExcelWork()
+                                xls.ExcelNew()
                             ElseIf iFlag = 2 Then
                                 If Form4.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                                     Dim Sheet As String
@@ -446,8 +446,8 @@ Partial Public Class Form1
                                     frmDialog5.ShowDialog()
                                     Sheet = frmDialog5.TextBox1.Text
                                     TopCell = frmDialog5.TextBox2.Text
-                                    Dim ExcelReader As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
-                                    ExcelReader.ExcelOpen()
+                                    Dim xls As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
+                                    xls.ExcelOpen()
                                 End If
                             End If
                         End If
@@ -485,8 +485,8 @@ Partial Public Class Form1
 
             iBldNum = 0
 
-            Dim dDmmyRst As Double
-            Dim dRestRng As Double
+            Dim dLstPtch1 As Double
+            Dim dLstPtch2 As Double
 
             If frmDialog8.Cancelflg = 0 Then
 
@@ -760,16 +760,16 @@ Partial Public Class Form1
 
                 Call MBoxMake()
 
-                Call ToueiMake1(dDmmyRst)
-                Call ToueiMake2(dDmmyRst, dRestRng)
-                If Tm = 3 Then Call ToueiMake3(dRestRng)
+                Call ToueiMake1(dLstPtch1)
+                Call ToueiMake2(dLstPtch1, dLstPtch2)
+                If Tm = 3 Then Call ToueiMake3(dLstPtch2)
 
                 '定尺=1800mmごとに区切って表を作成
 
 
                 Call TableMake1()
-                Call TableMake2(dDmmyRst)
-                If Tm = 3 Then Call TableMake3(dRestRng)
+                Call TableMake2(dLstPtch1)
+                If Tm = 3 Then Call TableMake3(dLstPtch2)
 
                 Me.Activate()
 
@@ -783,8 +783,8 @@ Partial Public Class Form1
                     '選択状態を得る
                     frmDialog4.GetFlg(iFlag)
                     If iFlag = 1 Then
-                        Dim ExcelReader As New ExcelWork()
-                        ExcelReader.ExcelNew()
+                        Dim xls As New ExcelWork()
+                        xls.ExcelNew()
                     ElseIf iFlag = 2 Then
                         If Form4.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                             Dim Sheet As String
@@ -794,14 +794,14 @@ Partial Public Class Form1
                             frmDialog5.ShowDialog()
                             Sheet = frmDialog5.TextBox1.Text
                             TopCell = frmDialog5.TextBox2.Text
-                            Dim ExcelReader As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
-                            ExcelReader.ExcelOpen()
+                            Dim xls As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
+                            xls.ExcelOpen()
                         Else
                             Form4.ShowDialog()
                             Form4.GetFlg(iFlag)
                             If iFlag = 1 Then
-                                Dim ExcelReader As New ExcelWork()
-                                ExcelReader.ExcelNew()
+                                Dim xls As New ExcelWork()
+                                xls.ExcelNew()
                             ElseIf iFlag = 2 Then
                                 If Form4.OpenFileDialog1.ShowDialog() = Windows.Forms.DialogResult.OK Then
                                     Dim Sheet As String
@@ -811,8 +811,8 @@ Partial Public Class Form1
                                     frmDialog5.ShowDialog()
                                     Sheet = frmDialog5.TextBox1.Text
                                     TopCell = frmDialog5.TextBox2.Text
-                                    Dim ExcelReader As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
-                                    ExcelReader.ExcelOpen()
+                                    Dim xls As New ExcelWork() With {.sPath = filename, .SheetName = Sheet, .TopCellName = TopCell}
+                                    xls.ExcelOpen()
                                 End If
                             End If
                         End If
