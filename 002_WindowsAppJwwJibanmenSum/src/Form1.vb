@@ -123,7 +123,7 @@ Public Class Form1
     Public Sub TextIn()
 
         Dim i As Integer, j As Integer, k As Integer, n As Integer, i2 As Integer
-        Dim iCngScaleW As String
+        Dim sSizeLine As String
         Dim sArrayX() As String, sArrayY() As String
         Dim Num As Integer, sLayerScale As String
         Dim sLayerOne As String
@@ -223,25 +223,24 @@ Public Class Form1
                 ' Each "hcw", "hch" and "hcd" line holds ten space-separated values after the
                 ' three-letter prefix. The tenth keeps its leading space.
                 If Strings.Left(sLayerOne, 3) = "hcw" Then
-                    iCngScaleW = sLayerOne
-                    Dim Number As Integer = iCngScaleW.Length
+                    sSizeLine = sLayerOne
 
                     j = 0
-                    Num = iCngScaleW.IndexOf(" ", 3)
+                    Num = sSizeLine.IndexOf(" ", 3)
                     ckNum(0) = Num
 
                     For j = 1 To 9
-                        Num = iCngScaleW.IndexOf(" ", ckNum(j - 1) + 1)
+                        Num = sSizeLine.IndexOf(" ", ckNum(j - 1) + 1)
                         ckNum(j) = Num
                     Next
 
                     j = 0
                     For j = 1 To 9
-                        sLayerNmW(j - 1) = iCngScaleW.Substring(ckNum(j - 1) + 1, ckNum(j) - ckNum(j - 1) - 1)
+                        sLayerNmW(j - 1) = sSizeLine.Substring(ckNum(j - 1) + 1, ckNum(j) - ckNum(j - 1) - 1)
                     Next
 
                     j = 10
-                    sLayerNmW(9) = iCngScaleW.Substring(ckNum(j - 1))
+                    sLayerNmW(9) = sSizeLine.Substring(ckNum(j - 1))
 
                 End If
             Next i
@@ -251,25 +250,24 @@ Public Class Form1
             For i = 0 To n
                 sLayerOne = sArrayJ(i)
                 If Strings.Left(sLayerOne, 3) = "hch" Then
-                    iCngScaleW = sLayerOne
-                    Dim Number As Integer = iCngScaleW.Length
+                    sSizeLine = sLayerOne
 
                     j = 0
-                    Num = iCngScaleW.IndexOf(" ", 3)
+                    Num = sSizeLine.IndexOf(" ", 3)
                     ckNum(0) = Num
 
                     For j = 1 To 9
-                        Num = iCngScaleW.IndexOf(" ", ckNum(j - 1) + 1)
+                        Num = sSizeLine.IndexOf(" ", ckNum(j - 1) + 1)
                         ckNum(j) = Num
                     Next
 
                     j = 0
                     For j = 1 To 9
-                        sLayerNmH(j - 1) = iCngScaleW.Substring(ckNum(j - 1) + 1, ckNum(j) - ckNum(j - 1) - 1)
+                        sLayerNmH(j - 1) = sSizeLine.Substring(ckNum(j - 1) + 1, ckNum(j) - ckNum(j - 1) - 1)
                     Next
 
                     j = 10
-                    sLayerNmH(9) = iCngScaleW.Substring(ckNum(j - 1))
+                    sLayerNmH(9) = sSizeLine.Substring(ckNum(j - 1))
 
                 End If
             Next i
@@ -279,25 +277,24 @@ Public Class Form1
             For i = 0 To n
                 sLayerOne = sArrayJ(i)
                 If Strings.Left(sLayerOne, 3) = "hcd" Then
-                    iCngScaleW = sLayerOne
-                    Dim Number As Integer = iCngScaleW.Length
+                    sSizeLine = sLayerOne
 
                     j = 0
-                    Num = iCngScaleW.IndexOf(" ", 3)
+                    Num = sSizeLine.IndexOf(" ", 3)
                     ckNum(0) = Num
 
                     For j = 1 To 9
-                        Num = iCngScaleW.IndexOf(" ", ckNum(j - 1) + 1)
+                        Num = sSizeLine.IndexOf(" ", ckNum(j - 1) + 1)
                         ckNum(j) = Num
                     Next
 
                     j = 0
                     For j = 1 To 9
-                        sLayerNmD(j - 1) = iCngScaleW.Substring(ckNum(j - 1) + 1, ckNum(j) - ckNum(j - 1) - 1)
+                        sLayerNmD(j - 1) = sSizeLine.Substring(ckNum(j - 1) + 1, ckNum(j) - ckNum(j - 1) - 1)
                     Next
 
                     j = 10
-                    sLayerNmD(9) = iCngScaleW.Substring(ckNum(j - 1))
+                    sLayerNmD(9) = sSizeLine.Substring(ckNum(j - 1))
 
                 End If
             Next i
