@@ -1,6 +1,5 @@
 Imports System.Runtime.InteropServices
 Imports Microsoft.Office.Interop
-Imports ClassLibraryThings
 Partial Public Class ExcelWork
 
     ''' <summary>

@@ -1,6 +1,4 @@
-Imports System.Runtime.InteropServices
 Imports System.IO
-Imports System.Data.OleDb
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

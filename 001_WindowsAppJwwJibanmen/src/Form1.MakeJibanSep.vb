@@ -1,7 +1,6 @@
 Option Strict Off
 Option Explicit On
 
-Imports ClassLibraryThings
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

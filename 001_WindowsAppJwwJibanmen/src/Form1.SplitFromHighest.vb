@@ -1,6 +1,3 @@
-Imports System.Math
-Imports Microsoft.VisualBasic.FileIO
-
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 

@@ -1,7 +1,4 @@
 Option Explicit On
-Imports ClassLibraryThings
-Imports System.IO
-Imports System.Text
 
 Partial Public Class TextWork
 

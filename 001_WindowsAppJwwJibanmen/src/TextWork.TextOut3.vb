@@ -1,6 +1,5 @@
 Option Strict Off
 Option Explicit On
-Imports System.Text
 Partial Public Class TextWork
     ''' <summary>
     ''' Rebuilds the exchange text in Hairetsu.sArrayJ for ground level ③ and then overwrites the
